@@ -399,17 +399,17 @@ Public Class APIgmpProuterProcess
         RouterStatus.PacketReceivedIpTv = RouterStatus.PacketReceivedIpTv + 1
 
         Dim ReceivedPacket As Packet = Packet.ParsePacket(e.Packet.LinkLayerType, e.Packet.Data)
-        Dim EthPacket As EthernetPacket = EthernetPacket.GetEncapsulated(ReceivedPacket)
+        Dim EthPacket As EthernetPacket = ReceivedPacket.Extract(Of EthernetPacket)()
 
-        If EthPacket.Type = EthernetPacketType.IpV4 Then
+        If EthPacket.Type = EthernetType.IPv4 Then
 
             ' Retrieve the Ethernet encapsulated IP Packet and relative information
-            IPv4 = CType(IpPacket.GetEncapsulated(ReceivedPacket), IPv4Packet)
+            IPv4 = CType(ReceivedPacket.Extract(Of IpPacket)(), IPv4Packet)
 
-            If IPv4.Protocol = IPProtocolType.IGMP Then
+            If IPv4.Protocol = ProtocolType.Igmp Then
 
                 ' Retrieve the IP encapsulated IGMP Packet and relative information
-                IGMPv2 = CType(IGMPv2Packet.GetEncapsulated(ReceivedPacket), IGMPv2Packet)
+                IGMPv2 = CType(ReceivedPacket.Extract(Of IGMPv2Packet)(), IGMPv2Packet)
                 IgmpGroup = IGMPv2.GroupAddress.ToString
                 IgmpSourceIp = IPv4.SourceAddress.ToString
 
@@ -442,7 +442,7 @@ Public Class APIgmpProuterProcess
                     IPv4.UpdateIPChecksum()
 
                     ' we need to replace Mac addresses with Router addresses
-                    EthPacket.SourceHwAddress = RouterStatus.HWAddresLan0
+                    EthPacket.SourceHardwareAddress = RouterStatus.HWAddresLan0
                     ' destination address need to stay the same SorceHwAddress is now PUBLIC !!!!
 
                     ' ready to send
@@ -474,7 +474,7 @@ Public Class APIgmpProuterProcess
 
                 End If
 
-            ElseIf IPv4.Protocol = IPProtocolType.UDP Then
+            ElseIf IPv4.Protocol = ProtocolType.Udp Then
 
                 ' UDP traffic passes the IpTv filter only towards the subscribed groups: this is the multicast stream to be relayed to Lan0
 
@@ -488,7 +488,7 @@ Public Class APIgmpProuterProcess
                     ' statistics update (for periodic single line logging)
                     RouterStatus.PacketSentUdpLan0 = RouterStatus.PacketSentUdpLan0 + 1
                     ' Counts the whole captured frame, Ethernet header included.
-                    RouterStatus.ByteSentUdpLan0 = RouterStatus.ByteSentUdpLan0 + ReceivedPacket.BytesHighPerformance.Length
+                    RouterStatus.ByteSentUdpLan0 = RouterStatus.ByteSentUdpLan0 + ReceivedPacket.BytesSegment.Length
 
                     ' we leave the source addresses untouched, we only update the identification and checksum
                     ' we have to update identification number to make the checksum work
@@ -542,17 +542,17 @@ Public Class APIgmpProuterProcess
         RouterStatus.PacketReceivedLan0 = RouterStatus.PacketReceivedLan0 + 1
 
         Dim ReceivedPacket As Packet = Packet.ParsePacket(e.Packet.LinkLayerType, e.Packet.Data)
-        Dim EthPacket As EthernetPacket = EthernetPacket.GetEncapsulated(ReceivedPacket)
+        Dim EthPacket As EthernetPacket = ReceivedPacket.Extract(Of EthernetPacket)()
 
-        If EthPacket.Type = EthernetPacketType.IpV4 Then
+        If EthPacket.Type = EthernetType.IPv4 Then
 
             ' Retrieve the Ethernet encapsulated IP Packet and relative information
-            IPv4 = CType(IpPacket.GetEncapsulated(ReceivedPacket), IPv4Packet)
+            IPv4 = CType(ReceivedPacket.Extract(Of IpPacket)(), IPv4Packet)
 
-            If IPv4.Protocol = IPProtocolType.IGMP Then
+            If IPv4.Protocol = ProtocolType.Igmp Then
 
                 ' Retrieve the IP encapsulated IGMP Packet and relative information
-                IGMPv2 = CType(IGMPv2Packet.GetEncapsulated(ReceivedPacket), IGMPv2Packet)
+                IGMPv2 = CType(ReceivedPacket.Extract(Of IGMPv2Packet)(), IGMPv2Packet)
                 IgmpGroup = IGMPv2.GroupAddress.ToString
                 IgmpSourceIp = IPv4.SourceAddress.ToString
 
@@ -606,7 +606,7 @@ Public Class APIgmpProuterProcess
                         IPv4.UpdateIPChecksum()
 
                         ' we need to replace Mac addresses with Router addresses
-                        EthPacket.SourceHwAddress = RouterStatus.HWAddresIpTv
+                        EthPacket.SourceHardwareAddress = RouterStatus.HWAddresIpTv
                         ' DestinationHwAddress should stay the same, SourceHwAddress is now PUBLIC !!!!
 
                         ' ready to send
@@ -673,7 +673,7 @@ Public Class APIgmpProuterProcess
                         IPv4.UpdateIPChecksum()
 
                         ' we need to replace Mac addresses with Router addresses
-                        EthPacket.SourceHwAddress = RouterStatus.HWAddresIpTv
+                        EthPacket.SourceHardwareAddress = RouterStatus.HWAddresIpTv
 
                         ' ready to send
                         ' number of packets sent by the router to the IpTv interface
@@ -701,7 +701,7 @@ Public Class APIgmpProuterProcess
 
                 End If
 
-            ElseIf IPv4.Protocol = IPProtocolType.UDP Then
+            ElseIf IPv4.Protocol = ProtocolType.Udp Then
 
                 ' we do not let UDP packets to pass through the Lan0 interface. This would only happen if we receive an UDP packet from an illegal Client towards the IpTv
                 ' write to the log file
@@ -742,7 +742,7 @@ Public Class APIgmpProuterProcess
 
     Private Function CalculateIgmpCheckSum(ByVal SomeBytes() As Byte) As UInt16
         ' the ones complement sum is calculated using the PacketDotNet library, then its two bytes are swapped
-        Dim WorkerVariable As Integer = Utils.ChecksumUtils.OnesComplementSum(SomeBytes)
+        Dim WorkerVariable As Integer = Utils.ChecksumUtils.OnesComplementSum(SomeBytes, 0, SomeBytes.Length)
         ' Swaps the two bytes. For 4660 (0x1234): Fix(4660 / 256) = 18 and the remainder is 52, so
         ' the result is 18 + 256 * 52 = 13330 (0x3412).
         WorkerVariable = CInt(Fix(WorkerVariable / 256) + (256 * (WorkerVariable - Fix(WorkerVariable / 256) * (256))))

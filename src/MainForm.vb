@@ -291,6 +291,16 @@ Public Class MainForm
         ThisFormStopRouter()
     End Sub
 
+    ''' <summary>
+    ''' Runs StartRouter on its own thread, which ThisFormStopRouter later joins.
+    ''' </summary>
+    Private Sub ThisFormStartRouter()
+        MyIgmpRouterProcessThread = New System.Threading.Thread(AddressOf MyIgmpRouterProcess.StartRouter)
+        MyIgmpRouterProcessThread.Start()
+        StartButton.Enabled = False
+        StopButton.Enabled = True
+    End Sub
+
     Private Sub ThisFormStopRouter()
         If MyIgmpRouterProcess.RouterControl.RouterIsRunning = True Then
             LabelRouterStatus.Text = "Stopping Router for shutdown"

@@ -1,0 +1,127 @@
+Imports System.IO
+Imports Xunit
+
+''' <summary>
+''' The main window as the program opens it: settings, status display and event log.
+''' </summary>
+Public Class FormTests
+    Private Sub Tick(ByVal Form As MainForm)
+        GetType(MainForm).GetMethod("MainTimer_Tick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Form, New Object() {Form.MainTimer, EventArgs.Empty})
+    End Sub
+
+    <Fact>
+    Public Sub MainWindowOpensWithResourcesAndInterfaces()
+        MakeInterfaces()
+        Dim Form As MainForm = ShowForm(NewFolder())
+        Assert.True(Form.Visible)
+        Assert.Equal(16, Form.Icon.Width)
+        Assert.Contains("239.255.255.255", Form.Label2.Text)
+        Assert.Equal("Select a network interface", Form.Interface1ComboBox.Items(0))
+        Assert.Contains(Entry(LanName, LanIp), Form.Interface2ComboBox.Items.Cast(Of String))
+        Assert.Equal("v1.0", Form.LabelVersion.Text)
+        Form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub DeviceInterfacesListPromptThenIpAndMac()
+        MakeInterfaces()
+        Dim Interfaces(0) As String
+        APIgmpProxyLib.GetDeviceInterfaces(Interfaces)
+        Assert.Equal("Select a network interface", Interfaces(0))
+        Assert.Contains(IpTvIp.PadRight(16) & PacketDotNet.Utils.HexPrinter.PrintMACAddress(Mac(IpTvName)).PadRight(17), Interfaces)
+    End Sub
+
+    <Fact>
+    Public Sub IniFileKeepsItsRules()
+        Dim IniFile As String = Path.Combine(NewFolder(), "Rules.ini")
+        Dim Ini As New DORLAFENIniFile
+        Ini.WriteString(IniFile, "[Main]", "Name", "First")
+        Ini.WriteString(IniFile, "[Main]", "NAME", "Value")
+        Assert.Contains("[-Main-]", File.ReadAllText(IniFile))
+        Assert.Equal("Value", Ini.GetString(IniFile, "[main]", "name", "Default"))
+        Ini.WriteBoolean(IniFile, "Main", "Flag", True)
+        Assert.Contains("Flag=-1", File.ReadAllText(IniFile))
+        Assert.True(Ini.GetBoolean(IniFile, "Main", "Flag", False))
+        Assert.Equal("Default", Ini.GetString(IniFile, "Main", "Missing", "Default"))
+        Assert.Equal(7, Ini.GetInteger(IniFile, "Main", "Name", 7))
+    End Sub
+
+    <Fact>
+    Public Sub SavedConfigIsLoadedByTheNextWindow()
+        MakeInterfaces()
+        Dim Folder As String = NewFolder()
+        Dim LogFolder As String = NewFolder()
+        Dim Form As MainForm = ShowForm(Folder)
+        Form.Interface1ComboBox.SelectedItem = Entry(IpTvName, IpTvIp)
+        Form.Interface2ComboBox.SelectedItem = Entry(LanName, LanIp)
+        Form.TextBoxSubscriptionTimeout.Text = "45"
+        Form.TextBoxRouterRestartTimeout.Text = "600"
+        Form.GroupAddressTextBox.Text = "239.0.0.0"
+        Form.GroupMaskTextBox.Text = "0.255.255.255"
+        Form.TextBoxLogFolder.Text = LogFolder
+        Form.CheckBoxLog.Checked = True
+        Form.CheckBoxFullUpdate.Checked = True
+        Form.Button1.PerformClick()
+        ' An address that does not parse is not saved.
+        Form.GroupAddressTextBox.Text = "no address"
+        Form.Button1.PerformClick()
+        Form.Close()
+
+        Dim Loaded As MainForm = ShowForm(Folder)
+        Assert.Equal(Entry(IpTvName, IpTvIp), Loaded.Interface1ComboBox.SelectedItem)
+        Assert.Equal(Entry(LanName, LanIp), Loaded.Interface2ComboBox.SelectedItem)
+        Assert.Equal("45", Loaded.TextBoxSubscriptionTimeout.Text)
+        Assert.Equal(45, Router(Loaded).RouterStatus.MembershipTimeout)
+        Assert.Equal("600", Loaded.TextBoxRouterRestartTimeout.Text)
+        Assert.Equal("239.0.0.0", Loaded.GroupAddressTextBox.Text)
+        Assert.Equal("0.255.255.255", Loaded.GroupMaskTextBox.Text)
+        Assert.Equal(LogFolder, Loaded.TextBoxLogFolder.Text)
+        Assert.True(Loaded.CheckBoxLog.Checked)
+        Assert.True(Loaded.CheckBoxFullUpdate.Checked)
+        Assert.False(Router(Loaded).RouterControl.RouterIsRunning)
+        Loaded.Close()
+    End Sub
+
+    <Fact>
+    Public Sub TimerTickShowsCountersAndSubscriptions()
+        Dim Form As MainForm = ShowForm(NewFolder())
+        Dim r As APIgmpProuterProcess = Router(Form)
+        r.RouterStatus.PacketReceivedIpTv = 7
+        r.RouterStatus.ByteSentUdpLan0 = 5242880
+        r.RouterStatus.SubscribedMulticastGroups("239.1.1.1") = "001 203.0.113.2"
+        r.RouterStatus.ClientSubscriptionsTime("239.1.1.1->203.0.113.2") = Now.Ticks.ToString
+        r.RouterStatus.ClientSubscriptionsTime("239.1.1.9->203.0.113.3") = Now.Ticks.ToString & " Expired"
+        ' Second 0 refreshes everything whatever the option, so the ticks keep clear of it.
+        WaitUntil(Function() Now.Second > 0 And Now.Second < 58, 3000)
+        Tick(Form)
+        Assert.Equal("7", Form.LabelReceivedIpTv.Text)
+        Assert.Equal("5.00 MB", Form.LabelUDPStreamKb.Text)
+        Assert.Contains("239.1.1.1 -> 203.0.113.2", Form.TextBoxSubscriptions.Text)
+        Assert.Contains("239.1.1.1->203.0.113.2 in 12", Form.TextBoxSubscriptions.Text)
+        Assert.Contains("239.1.1.9->203.0.113.3 Last seen", Form.TextBoxSubscriptions.Text)
+        Assert.Contains("(Expired)", Form.TextBoxSubscriptions.Text)
+        ' Once per minute: the other ticks leave the counters as they are.
+        Form.CheckBoxFullUpdate.Checked = True
+        r.RouterStatus.PacketReceivedIpTv = 8
+        Tick(Form)
+        Assert.Equal("7", Form.LabelReceivedIpTv.Text)
+        Form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub LogLinesGoToTheDayFileOnlyWhileLogging()
+        Dim Form As MainForm = ShowForm(NewFolder())
+        Dim r As APIgmpProuterProcess = Router(Form)
+        Dim LogFolder As String = NewFolder()
+        Form.TextBoxLogFolder.Text = LogFolder
+        Form.CheckBoxLog.Checked = True
+        r.MyLogStringLN("Line while logging")
+        r.MyLogFlush()
+        Form.CheckBoxLog.Checked = False
+        r.MyLogStringLN("Line while not logging")
+        Dim Text As String = File.ReadAllText(Path.Combine(LogFolder, "APIgmpProxy-" & Now.ToString("yyyy-MM-dd") & ".log"))
+        Assert.Contains("] Line while logging", Text)
+        Assert.DoesNotContain("Line while not logging", Text)
+        Form.Close()
+    End Sub
+End Class

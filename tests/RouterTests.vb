@@ -1,0 +1,164 @@
+Imports PacketDotNet
+Imports Xunit
+
+''' <summary>
+''' The router as the window runs it, on the test's veth pairs: frames go into the peers of
+''' interfaces 1 and 2 and come out of the other peer.
+''' </summary>
+Public Class RouterTests
+    Private Const Client As String = "203.0.113.2"
+    Private Const Group As String = "239.1.1.1"
+
+    Private Function Report(ByVal ReportGroup As String) As EthernetPacket
+        Return IgmpFrame(LanName & "peer", Client, ReportGroup, &H16, ReportGroup)
+    End Function
+
+    <Fact>
+    Public Sub StartAndStopRouter()
+        Dim Form As MainForm = StartedForm()
+        Assert.True(Router(Form).RouterControl.RouterIsRunning)
+        Assert.False(Form.StartButton.Enabled)
+        Assert.True(Form.StopButton.Enabled)
+        Form.StopButton.PerformClick()
+        Assert.False(Router(Form).RouterControl.RouterIsRunning)
+        Assert.Equal("Not Running", Form.LabelRouterStatus.Text)
+        Assert.True(Form.StartButton.Enabled)
+        Assert.False(Form.StopButton.Enabled)
+        Form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub SavedAutostartStartsTheRouterMinimized()
+        MakeInterfaces()
+        Dim Folder As String = NewFolder()
+        Dim Form As MainForm = ShowForm(Folder)
+        Form.Interface1ComboBox.SelectedItem = Entry(IpTvName, IpTvIp)
+        Form.Interface2ComboBox.SelectedItem = Entry(LanName, LanIp)
+        Form.AutoStartRouterCheckBox.Checked = True
+        Form.CheckBoxAutoMinimizeWindow.Checked = True
+        Form.Button1.PerformClick()
+        Form.Close()
+        Dim Started As MainForm = ShowForm(Folder)
+        Assert.True(WaitUntil(Function() Router(Started).RouterControl.Message.StartsWith("Running since"), 5000))
+        Assert.False(Started.StartButton.Enabled)
+        StopForm(Started)
+    End Sub
+
+    <Fact>
+    Public Sub QueryIsRelayedToLanWithItsAddresses()
+        Dim Form As MainForm = StartedForm()
+        Using Lan As New Peer(LanName & "peer", "igmp and igmp[0] = 0x11")
+            Using IpTv As New Peer(IpTvName & "peer", "igmp and igmp[0] = 0x11")
+                IpTv.Send(IgmpFrame(IpTvName & "peer", "198.51.100.2", "224.0.0.1", &H11, "0.0.0.0"))
+                Dim Relayed As EthernetPacket = Lan.WaitFrame(3000)
+                Assert.NotNull(Relayed)
+                Dim Ip As IPv4Packet = Relayed.Extract(Of IPv4Packet)()
+                Assert.Equal(LanIp, Ip.SourceAddress.ToString)
+                Assert.Equal(Mac(LanName), Relayed.SourceHardwareAddress)
+                Assert.True(Ip.ValidIPChecksum)
+                Assert.Equal(1UL, Router(Form).RouterStatus.PacketQueryRequest)
+            End Using
+        End Using
+        StopForm(Form)
+    End Sub
+
+    <Fact>
+    Public Sub ReportAndLeaveAreRelayedAndKeepTheTable()
+        Dim Form As MainForm = StartedForm()
+        Dim r As APIgmpProuterProcess = Router(Form)
+        Using IpTv As New Peer(IpTvName & "peer", "igmp and igmp[0] = 0x16 and src " & IpTvIp)
+            Using Lan As New Peer(LanName & "peer", "igmp")
+                Lan.Send(Report(Group))
+                Dim Relayed As EthernetPacket = IpTv.WaitFrame(3000)
+                Assert.NotNull(Relayed)
+                Assert.Equal(Mac(IpTvName), Relayed.SourceHardwareAddress)
+                Assert.Equal("001 " & Client, r.RouterStatus.SubscribedMulticastGroups(Group))
+                Assert.Contains(Group, r.RouterStatus.InterfaceIpTvFilterRequested)
+            End Using
+        End Using
+        Using IpTv As New Peer(IpTvName & "peer", "igmp and igmp[0] = 0x17 and src " & IpTvIp)
+            Using Lan As New Peer(LanName & "peer", "igmp")
+                Lan.Send(IgmpFrame(LanName & "peer", Client, "224.0.0.2", &H17, Group))
+                Assert.NotNull(IpTv.WaitFrame(3000))
+                Assert.Null(r.RouterStatus.SubscribedMulticastGroups(Group))
+                Assert.EndsWith("SelfRemoved", r.RouterStatus.ClientSubscriptionsTime(Group & "->" & Client))
+            End Using
+        End Using
+        StopForm(Form)
+    End Sub
+
+    <Fact>
+    Public Sub UdpToSubscribedGroupIsRelayedAndCounted()
+        Dim Form As MainForm = StartedForm()
+        Dim r As APIgmpProuterProcess = Router(Form)
+        Using Lan As New Peer(LanName & "peer", "udp")
+            Lan.Send(Report(Group))
+            Assert.True(WaitUntil(Function() r.RouterStatus.InterfaceIpTv.Filter.Contains(Group), 3000))
+            Using IpTv As New Peer(IpTvName & "peer", "igmp")
+                IpTv.Send(Frame(IpTvName & "peer", "198.51.100.2", Group, ProtocolType.Udp, New Byte(99) {}))
+                Dim Relayed As EthernetPacket = Lan.WaitFrame(3000)
+                Assert.NotNull(Relayed)
+                Assert.Equal(Group, Relayed.Extract(Of IPv4Packet)().DestinationAddress.ToString)
+            End Using
+        End Using
+        Assert.Equal(1UL, r.RouterStatus.PacketSentUdpLan0)
+        Assert.Equal(142UL, r.RouterStatus.ByteSentUdpLan0)
+        StopForm(Form)
+    End Sub
+
+    <Fact>
+    Public Sub ReportOutsideRoutedRangeIsDropped()
+        Dim Form As MainForm = StartedForm()
+        Dim r As APIgmpProuterProcess = Router(Form)
+        Form.GroupAddressTextBox.Text = "239.1.0.0"
+        Form.GroupMaskTextBox.Text = "0.0.255.255"
+        Using IpTv As New Peer(IpTvName & "peer", "igmp and igmp[0] = 0x16 and src " & IpTvIp)
+            Using Lan As New Peer(LanName & "peer", "igmp")
+                Dim Dropped As ULong = r.RouterStatus.PacketDropped
+                Lan.Send(Report("239.2.2.2"))
+                Assert.Null(IpTv.WaitFrame(1500))
+                Assert.True(r.RouterStatus.PacketDropped > Dropped)
+                Assert.Equal(0, r.RouterStatus.SubscribedMulticastGroups.Count)
+            End Using
+        End Using
+        StopForm(Form)
+    End Sub
+
+    <Fact>
+    Public Sub UnrefreshedSubscriptionExpires()
+        Dim Form As MainForm = StartedForm()
+        Dim r As APIgmpProuterProcess = Router(Form)
+        r.RouterStatus.MembershipTimeout = 2
+        Using Lan As New Peer(LanName & "peer", "igmp")
+            Lan.Send(Report(Group))
+            Assert.True(WaitUntil(Function() r.RouterStatus.ClientLostRequest = 1UL, 6000))
+        End Using
+        Assert.EndsWith("Expired", r.RouterStatus.ClientSubscriptionsTime(Group & "->" & Client))
+        Assert.Null(r.RouterStatus.SubscribedMulticastGroups(Group))
+        StopForm(Form)
+    End Sub
+
+    <Fact>
+    Public Sub RouterRestartsWithoutQueriesAndKeepsRelaying()
+        Dim Form As MainForm = StartedForm()
+        Dim r As APIgmpProuterProcess = Router(Form)
+        Dim LogFolder As String = NewFolder()
+        Form.TextBoxLogFolder.Text = LogFolder
+        Form.CheckBoxLog.Checked = True
+        r.RouterStatus.RouterRestartTimeout = 2
+        Dim LogFile As String = IO.Path.Combine(LogFolder, "APIgmpProxy-" & Now.ToString("yyyy-MM-dd") & ".log")
+        Assert.True(WaitUntil(Function()
+                                  r.MyLogFlush()
+                                  Return IO.File.Exists(LogFile) AndAlso IO.File.ReadAllText(LogFile).Contains("Info : Router Restart Complete.")
+                              End Function, 8000))
+        r.RouterStatus.RouterRestartTimeout = 1800
+        Assert.Contains("Error: Restarting Router ...", IO.File.ReadAllText(LogFile))
+        Using IpTv As New Peer(IpTvName & "peer", "igmp and igmp[0] = 0x16 and src " & IpTvIp)
+            Using Lan As New Peer(LanName & "peer", "igmp")
+                Lan.Send(Report(Group))
+                Assert.NotNull(IpTv.WaitFrame(3000))
+            End Using
+        End Using
+        StopForm(Form)
+    End Sub
+End Class
