@@ -83,6 +83,21 @@ Public Class FormTests
     End Sub
 
     <Fact>
+    Public Sub SaveAndExitSavesAndEndsTheProgram()
+        ' The program runs on its own, since End ends the process; xdotool clicks its button, whose
+        ' left part lies at x 615 whether or not the window is scaled to its font.
+        Dim Folder As String = NewFolder()
+        SaveSetting("APIgmpProxy", "APIgmpProxy", "ConfigFolder", Folder)
+        Dim Program As Process = Process.Start("mono", GetType(MainForm).Assembly.Location)
+        Dim Search As New ProcessStartInfo("xdotool", "search --sync --name ""^APIgmpProxy - An IGMP proxy router$""") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Dim Window As String = Process.Start(Search).StandardOutput.ReadLine()
+        Threading.Thread.Sleep(1000)
+        Process.Start("xdotool", "mousemove --window " & Window & " 615 15 click 1").WaitForExit()
+        Assert.True(Program.WaitForExit(10000))
+        Assert.Contains("SubscriptionTimeout=120", File.ReadAllText(Path.Combine(Folder, "APIgmpProxy.ini")))
+    End Sub
+
+    <Fact>
     Public Sub TimerTickShowsCountersAndSubscriptions()
         Dim Form As MainForm = ShowForm(NewFolder())
         Dim r As APIgmpProuterProcess = Router(Form)
@@ -124,4 +139,54 @@ Public Class FormTests
         Assert.DoesNotContain("Line while not logging", Text)
         Form.Close()
     End Sub
+
+    <Fact>
+    Public Sub ViewLogOpensTheLogFolderWithTodaysFileSelected()
+        ' A script named explorer.exe first on PATH records what View Log asks of it.
+        Dim Bin As String = NewFolder()
+        File.WriteAllText(Path.Combine(Bin, "explorer.exe"), "#!/bin/sh" & vbLf & "echo ""$@"" > " & Bin & "/asked" & vbLf)
+        Process.Start("chmod", "+x " & Bin & "/explorer.exe").WaitForExit()
+        Environment.SetEnvironmentVariable("PATH", Bin & ":" & Environment.GetEnvironmentVariable("PATH"))
+        Dim Form As MainForm = ShowForm(NewFolder())
+        Dim LogFolder As String = NewFolder()
+        Form.TextBoxLogFolder.Text = LogFolder
+        Form.CheckBoxLog.Checked = True
+        Router(Form).MyLogStringLN("Line to view")
+        Form.ButtonViewLog.PerformClick()
+        Assert.True(WaitUntil(Function() File.Exists(Bin & "/asked"), 5000))
+        Assert.Equal("/select," & LogFolder & "\APIgmpProxy-" & Now.ToString("yyyy-MM-dd") & ".log", File.ReadAllText(Bin & "/asked").Trim)
+        Form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub BrowseSetsTheChosenLogFolder()
+        Dim Form As MainForm = ShowForm(NewFolder())
+        Dim LogFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "Logs")
+        IO.Directory.CreateDirectory(Path.Combine(LogFolder, "Chosen"))
+        Form.TextBoxLogFolder.Text = LogFolder
+        ' The dialog opens with the folder selected; a timer chooses its subfolder and clicks OK.
+        Dim Clicker As New Timer With {.Interval = 500}
+        AddHandler Clicker.Tick, Sub()
+                                     For Each Dialog As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                         If Dialog IsNot Form Then ClickOk(Dialog)
+                                     Next
+                                 End Sub
+        Clicker.Start()
+        Form.Button3.PerformClick()
+        Clicker.Stop()
+        Assert.Equal(Path.Combine(LogFolder, "Chosen"), Form.TextBoxLogFolder.Text)
+        Form.Close()
+    End Sub
+
+    Private Sub ClickOk(ByVal Parent As Control)
+        For Each Child As Control In Parent.Controls.Cast(Of Control).ToArray()
+            If TypeOf Child Is TreeView Then
+                CType(Child, TreeView).SelectedNode.Expand()
+                CType(Child, TreeView).SelectedNode = CType(Child, TreeView).SelectedNode.Nodes(0)
+            End If
+            If TypeOf Child Is Button AndAlso Child.Text = "OK" Then CType(Child, Button).PerformClick()
+            ClickOk(Child)
+        Next
+    End Sub
 End Class
+

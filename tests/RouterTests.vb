@@ -13,6 +13,23 @@ Public Class RouterTests
         Return IgmpFrame(LanName & "peer", Client, ReportGroup, &H16, ReportGroup)
     End Function
 
+    ''' <summary>
+    ''' Sends a frame into one interface's peer; returns the first frame that passes the filter
+    ''' out of the other interface's peer, or Nothing.
+    ''' </summary>
+    Private Function Relayed(ByVal Sent As EthernetPacket, ByVal FromName As String, ByVal ToName As String, ByVal ToFilter As String, ByVal Milliseconds As Integer) As EthernetPacket
+        Using Receiver As New Peer(ToName & "peer", ToFilter)
+            Using Sender As New Peer(FromName & "peer", "igmp")
+                Sender.Send(Sent)
+                Return Receiver.WaitFrame(Milliseconds)
+            End Using
+        End Using
+    End Function
+
+    Private Function RelayedToIpTv(ByVal Sent As EthernetPacket, ByVal IgmpType As String, ByVal Milliseconds As Integer) As EthernetPacket
+        Return Relayed(Sent, LanName, IpTvName, "igmp and igmp[0] = " & IgmpType & " and src " & IpTvIp, Milliseconds)
+    End Function
+
     <Fact>
     Public Sub StartAndStopRouter()
         Dim Form As MainForm = StartedForm()
@@ -47,18 +64,14 @@ Public Class RouterTests
     <Fact>
     Public Sub QueryIsRelayedToLanWithItsAddresses()
         Dim Form As MainForm = StartedForm()
-        Using Lan As New Peer(LanName & "peer", "igmp and igmp[0] = 0x11")
-            Using IpTv As New Peer(IpTvName & "peer", "igmp and igmp[0] = 0x11")
-                IpTv.Send(IgmpFrame(IpTvName & "peer", "198.51.100.2", "224.0.0.1", &H11, "0.0.0.0"))
-                Dim Relayed As EthernetPacket = Lan.WaitFrame(3000)
-                Assert.NotNull(Relayed)
-                Dim Ip As IPv4Packet = Relayed.Extract(Of IPv4Packet)()
-                Assert.Equal(LanIp, Ip.SourceAddress.ToString)
-                Assert.Equal(Mac(LanName), Relayed.SourceHardwareAddress)
-                Assert.True(Ip.ValidIPChecksum)
-                Assert.Equal(1UL, Router(Form).RouterStatus.PacketQueryRequest)
-            End Using
-        End Using
+        Dim Query As EthernetPacket = IgmpFrame(IpTvName & "peer", "198.51.100.2", "224.0.0.1", &H11, "0.0.0.0")
+        Dim Out As EthernetPacket = Relayed(Query, IpTvName, LanName, "igmp and igmp[0] = 0x11", 3000)
+        Assert.NotNull(Out)
+        Dim Ip As IPv4Packet = Out.Extract(Of IPv4Packet)()
+        Assert.Equal(LanIp, Ip.SourceAddress.ToString)
+        Assert.Equal(Mac(LanName), Out.SourceHardwareAddress)
+        Assert.True(Ip.ValidIPChecksum)
+        Assert.Equal(1UL, Router(Form).RouterStatus.PacketQueryRequest)
         StopForm(Form)
     End Sub
 
@@ -66,24 +79,14 @@ Public Class RouterTests
     Public Sub ReportAndLeaveAreRelayedAndKeepTheTable()
         Dim Form As MainForm = StartedForm()
         Dim r As APIgmpProuterProcess = Router(Form)
-        Using IpTv As New Peer(IpTvName & "peer", "igmp and igmp[0] = 0x16 and src " & IpTvIp)
-            Using Lan As New Peer(LanName & "peer", "igmp")
-                Lan.Send(Report(Group))
-                Dim Relayed As EthernetPacket = IpTv.WaitFrame(3000)
-                Assert.NotNull(Relayed)
-                Assert.Equal(Mac(IpTvName), Relayed.SourceHardwareAddress)
-                Assert.Equal("001 " & Client, r.RouterStatus.SubscribedMulticastGroups(Group))
-                Assert.Contains(Group, r.RouterStatus.InterfaceIpTvFilterRequested)
-            End Using
-        End Using
-        Using IpTv As New Peer(IpTvName & "peer", "igmp and igmp[0] = 0x17 and src " & IpTvIp)
-            Using Lan As New Peer(LanName & "peer", "igmp")
-                Lan.Send(IgmpFrame(LanName & "peer", Client, "224.0.0.2", &H17, Group))
-                Assert.NotNull(IpTv.WaitFrame(3000))
-                Assert.Null(r.RouterStatus.SubscribedMulticastGroups(Group))
-                Assert.EndsWith("SelfRemoved", r.RouterStatus.ClientSubscriptionsTime(Group & "->" & Client))
-            End Using
-        End Using
+        Dim Out As EthernetPacket = RelayedToIpTv(Report(Group), "0x16", 3000)
+        Assert.NotNull(Out)
+        Assert.Equal(Mac(IpTvName), Out.SourceHardwareAddress)
+        Assert.Equal("001 " & Client, r.RouterStatus.SubscribedMulticastGroups(Group))
+        Assert.Contains(Group, r.RouterStatus.InterfaceIpTvFilterRequested)
+        Assert.NotNull(RelayedToIpTv(IgmpFrame(LanName & "peer", Client, "224.0.0.2", &H17, Group), "0x17", 3000))
+        Assert.Null(r.RouterStatus.SubscribedMulticastGroups(Group))
+        Assert.EndsWith("SelfRemoved", r.RouterStatus.ClientSubscriptionsTime(Group & "->" & Client))
         StopForm(Form)
     End Sub
 
@@ -91,16 +94,11 @@ Public Class RouterTests
     Public Sub UdpToSubscribedGroupIsRelayedAndCounted()
         Dim Form As MainForm = StartedForm()
         Dim r As APIgmpProuterProcess = Router(Form)
-        Using Lan As New Peer(LanName & "peer", "udp")
-            Lan.Send(Report(Group))
-            Assert.True(WaitUntil(Function() r.RouterStatus.InterfaceIpTv.Filter.Contains(Group), 3000))
-            Using IpTv As New Peer(IpTvName & "peer", "igmp")
-                IpTv.Send(Frame(IpTvName & "peer", "198.51.100.2", Group, ProtocolType.Udp, New Byte(99) {}))
-                Dim Relayed As EthernetPacket = Lan.WaitFrame(3000)
-                Assert.NotNull(Relayed)
-                Assert.Equal(Group, Relayed.Extract(Of IPv4Packet)().DestinationAddress.ToString)
-            End Using
-        End Using
+        Assert.NotNull(RelayedToIpTv(Report(Group), "0x16", 3000))
+        Assert.True(WaitUntil(Function() r.RouterStatus.InterfaceIpTv.Filter.Contains(Group), 3000))
+        Dim Out As EthernetPacket = Relayed(Frame(IpTvName & "peer", "198.51.100.2", Group, ProtocolType.Udp, New Byte(99) {}), IpTvName, LanName, "udp", 3000)
+        Assert.NotNull(Out)
+        Assert.Equal(Group, Out.Extract(Of IPv4Packet)().DestinationAddress.ToString)
         Assert.Equal(1UL, r.RouterStatus.PacketSentUdpLan0)
         Assert.Equal(142UL, r.RouterStatus.ByteSentUdpLan0)
         StopForm(Form)
@@ -112,15 +110,10 @@ Public Class RouterTests
         Dim r As APIgmpProuterProcess = Router(Form)
         Form.GroupAddressTextBox.Text = "239.1.0.0"
         Form.GroupMaskTextBox.Text = "0.0.255.255"
-        Using IpTv As New Peer(IpTvName & "peer", "igmp and igmp[0] = 0x16 and src " & IpTvIp)
-            Using Lan As New Peer(LanName & "peer", "igmp")
-                Dim Dropped As ULong = r.RouterStatus.PacketDropped
-                Lan.Send(Report("239.2.2.2"))
-                Assert.Null(IpTv.WaitFrame(1500))
-                Assert.True(r.RouterStatus.PacketDropped > Dropped)
-                Assert.Equal(0, r.RouterStatus.SubscribedMulticastGroups.Count)
-            End Using
-        End Using
+        Dim Dropped As ULong = r.RouterStatus.PacketDropped
+        Assert.Null(RelayedToIpTv(Report("239.2.2.2"), "0x16", 1500))
+        Assert.True(r.RouterStatus.PacketDropped > Dropped)
+        Assert.Equal(0, r.RouterStatus.SubscribedMulticastGroups.Count)
         StopForm(Form)
     End Sub
 
@@ -153,12 +146,7 @@ Public Class RouterTests
                               End Function, 8000))
         r.RouterStatus.RouterRestartTimeout = 1800
         Assert.Contains("Error: Restarting Router ...", IO.File.ReadAllText(LogFile))
-        Using IpTv As New Peer(IpTvName & "peer", "igmp and igmp[0] = 0x16 and src " & IpTvIp)
-            Using Lan As New Peer(LanName & "peer", "igmp")
-                Lan.Send(Report(Group))
-                Assert.NotNull(IpTv.WaitFrame(3000))
-            End Using
-        End Using
+        Assert.NotNull(RelayedToIpTv(Report(Group), "0x16", 3000))
         StopForm(Form)
     End Sub
 End Class

@@ -146,7 +146,7 @@ Module TestNetwork
     Public Function ShowForm(ByVal ConfigFolder As String) As MainForm
         ' A test that failed may have left its router running: it is stopped first.
         For Each Old As MainForm In Shown
-            Router(Old).StopRouter()
+            If Router(Old).RouterControl.RouterIsRunning Then Router(Old).StopRouter()
             WaitUntil(Function() Not Router(Old).RouterControl.RouterIsRunning, 5000)
         Next
         Shown.Clear()

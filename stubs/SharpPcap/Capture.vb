@@ -10,7 +10,6 @@ Imports System.Threading
 ''' How a device is opened: Promiscuous also captures frames not addressed to the device.
 ''' </summary>
 Public Enum DeviceMode
-    Normal = 0
     Promiscuous = 1
 End Enum
 
@@ -32,11 +31,9 @@ End Class
 Public Class CaptureEventArgs
     Inherits EventArgs
     Public ReadOnly Packet As RawCapture
-    Public ReadOnly Device As ICaptureDevice
 
-    Public Sub New(ByVal Packet As RawCapture, ByVal Device As ICaptureDevice)
+    Public Sub New(ByVal Packet As RawCapture)
         Me.Packet = Packet
-        Me.Device = Device
     End Sub
 End Class
 
@@ -212,7 +209,7 @@ Namespace WinPcap
                 If Result = 1 AndAlso Capturing Then
                     Dim Bytes(Marshal.ReadInt32(Header, 2 * IntPtr.Size) - 1) As Byte
                     Marshal.Copy(Data, Bytes, 0, Bytes.Length)
-                    RaiseEvent OnPacketArrival(Me, New CaptureEventArgs(New RawCapture(LinkType, Bytes), Me))
+                    RaiseEvent OnPacketArrival(Me, New CaptureEventArgs(New RawCapture(LinkType, Bytes)))
                 End If
             Loop
         End Sub
