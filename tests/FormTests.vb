@@ -83,6 +83,22 @@ Public Class FormTests
     End Sub
 
     <Fact>
+    Public Sub OutOfRangeTimeoutsAreSavedAsDefaults()
+        Dim Folder As String = NewFolder()
+        Dim Form As MainForm = ShowForm(Folder)
+        Form.TextBoxSubscriptionTimeout.Text = "30"
+        Form.TextBoxRouterRestartTimeout.Text = "121"
+        Dim Clicker As Timer = OkClicker(Form)
+        Form.Button1.PerformClick()
+        Clicker.Stop()
+        Dim Saved As String = File.ReadAllText(Path.Combine(Folder, "APIgmpProxy.ini"))
+        Assert.Contains("SubscriptionTimeout=120", Saved)
+        Assert.Contains("RouterRestartTimeout=1800", Saved)
+        Assert.Equal(120, Router(Form).RouterStatus.MembershipTimeout)
+        Form.Close()
+    End Sub
+
+    <Fact>
     Public Sub SaveAndExitSavesAndEndsTheProgram()
         ' The program runs on its own, since End ends the process; xdotool clicks its button, whose
         ' left part lies at x 615 whether or not the window is scaled to its font.
@@ -164,7 +180,19 @@ Public Class FormTests
         Dim LogFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "Logs")
         IO.Directory.CreateDirectory(Path.Combine(LogFolder, "Chosen"))
         Form.TextBoxLogFolder.Text = LogFolder
-        ' The dialog opens with the folder selected; a timer chooses its subfolder and clicks OK.
+        ' The dialog opens with the folder selected; the timer chooses its subfolder and clicks OK.
+        Dim Clicker As Timer = OkClicker(Form)
+        Form.Button3.PerformClick()
+        Clicker.Stop()
+        Assert.Equal(Path.Combine(LogFolder, "Chosen"), Form.TextBoxLogFolder.Text)
+        Form.Close()
+    End Sub
+
+    ''' <summary>
+    ''' A timer that clicks OK on the dialogs opened over the window, choosing first the first
+    ''' subfolder in a folder tree.
+    ''' </summary>
+    Private Function OkClicker(ByVal Form As MainForm) As Timer
         Dim Clicker As New Timer With {.Interval = 500}
         AddHandler Clicker.Tick, Sub()
                                      For Each Dialog As Form In Application.OpenForms.Cast(Of Form).ToArray()
@@ -172,11 +200,8 @@ Public Class FormTests
                                      Next
                                  End Sub
         Clicker.Start()
-        Form.Button3.PerformClick()
-        Clicker.Stop()
-        Assert.Equal(Path.Combine(LogFolder, "Chosen"), Form.TextBoxLogFolder.Text)
-        Form.Close()
-    End Sub
+        Return Clicker
+    End Function
 
     Private Sub ClickOk(ByVal Parent As Control)
         For Each Child As Control In Parent.Controls.Cast(Of Control).ToArray()
