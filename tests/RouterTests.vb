@@ -64,7 +64,7 @@ Public Class RouterTests
     <Fact>
     Public Sub QueryIsRelayedToLanWithItsAddresses()
         Dim Form As MainForm = StartedForm()
-        Dim Query As EthernetPacket = IgmpFrame(IpTvName & "peer", "198.51.100.2", "224.0.0.1", &H11, "0.0.0.0")
+        Dim Query As EthernetPacket = IgmpFrame(IpTvName & "peer", "198.51.100.2", Group, &H11, Group)
         Dim Out As EthernetPacket = Relayed(Query, IpTvName, LanName, "igmp and igmp[0] = 0x11", 3000)
         Assert.NotNull(Out)
         Dim Ip As IPv4Packet = Out.Extract(Of IPv4Packet)()
@@ -84,7 +84,7 @@ Public Class RouterTests
         Assert.Equal(Mac(IpTvName), Out.SourceHardwareAddress)
         Assert.Equal("001 " & Client, r.RouterStatus.SubscribedMulticastGroups(Group))
         Assert.Contains(Group, r.RouterStatus.InterfaceIpTvFilterRequested)
-        Assert.NotNull(RelayedToIpTv(IgmpFrame(LanName & "peer", Client, "224.0.0.2", &H17, Group), "0x17", 3000))
+        Assert.NotNull(RelayedToIpTv(IgmpFrame(LanName & "peer", Client, Group, &H17, Group), "0x17", 3000))
         Assert.Null(r.RouterStatus.SubscribedMulticastGroups(Group))
         Assert.EndsWith("SelfRemoved", r.RouterStatus.ClientSubscriptionsTime(Group & "->" & Client))
         StopForm(Form)
