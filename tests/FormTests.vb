@@ -52,8 +52,7 @@ Public Class FormTests
         Dim Folder As String = NewFolder()
         Dim LogFolder As String = NewFolder()
         Dim Form As MainForm = ShowForm(Folder)
-        Form.Interface1ComboBox.SelectedItem = Entry(IpTvName, IpTvIp)
-        Form.Interface2ComboBox.SelectedItem = Entry(LanName, LanIp)
+        ChooseInterfaces(Form)
         Form.TextBoxSubscriptionTimeout.Text = "45"
         Form.TextBoxRouterRestartTimeout.Text = "600"
         Form.GroupAddressTextBox.Text = "239.0.0.0"

@@ -49,8 +49,7 @@ Public Class RouterTests
         MakeInterfaces()
         Dim Folder As String = NewFolder()
         Dim Form As MainForm = ShowForm(Folder)
-        Form.Interface1ComboBox.SelectedItem = Entry(IpTvName, IpTvIp)
-        Form.Interface2ComboBox.SelectedItem = Entry(LanName, LanIp)
+        ChooseInterfaces(Form)
         Form.AutoStartRouterCheckBox.Checked = True
         Form.CheckBoxAutoMinimizeWindow.Checked = True
         Form.Button1.PerformClick()

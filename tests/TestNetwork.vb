@@ -163,13 +163,20 @@ Module TestNetwork
     End Function
 
     ''' <summary>
-    ''' Chooses both interfaces in the combos and clicks Start Router, as a user does.
+    ''' Chooses the test's interfaces 1 and 2 in the combos, as a user does.
+    ''' </summary>
+    Public Sub ChooseInterfaces(ByVal Form As MainForm)
+        Form.Interface1ComboBox.SelectedItem = Entry(IpTvName, IpTvIp)
+        Form.Interface2ComboBox.SelectedItem = Entry(LanName, LanIp)
+    End Sub
+
+    ''' <summary>
+    ''' Chooses both interfaces and clicks Start Router.
     ''' </summary>
     Public Function StartedForm() As MainForm
         MakeInterfaces()
         Dim Form As MainForm = ShowForm(NewFolder())
-        Form.Interface1ComboBox.SelectedItem = Entry(IpTvName, IpTvIp)
-        Form.Interface2ComboBox.SelectedItem = Entry(LanName, LanIp)
+        ChooseInterfaces(Form)
         Form.StartButton.PerformClick()
         WaitUntil(Function() Router(Form).RouterControl.Message.StartsWith("Running since"), 5000)
         Return Form
