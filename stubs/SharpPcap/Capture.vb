@@ -125,7 +125,7 @@ Namespace WinPcap
 
         ''' <summary>
         ''' Reads a pcap_if entry: name, then its address list, keeping AF_INET (2) and AF_PACKET (17)
-        ''' entries. The MAC is taken from NetworkInterface when libpcap gives no AF_PACKET entry.
+        ''' entries; the MAC comes from the AF_PACKET entry.
         ''' </summary>
         Friend Sub New(ByVal PcapIf As IntPtr)
             Name = Marshal.PtrToStringAnsi(Marshal.ReadIntPtr(PcapIf, IntPtr.Size))
@@ -146,11 +146,6 @@ Namespace WinPcap
                 End If
                 Address = Marshal.ReadIntPtr(Address)
             Loop
-            If Not Addresses.Exists(Function(a) a.Addr.sa_family = 0) Then
-                For Each Nic As NetworkInterface In NetworkInterface.GetAllNetworkInterfaces()
-                    If Nic.Name = Name Then Addresses.Add(New PcapAddress With {.Addr = New Sockaddr With {.sa_family = 0, .hardwareAddress = Nic.GetPhysicalAddress()}})
-                Next
-            End If
         End Sub
 
         Public Sub Open(ByVal Mode As DeviceMode, ByVal ReadTimeoutMilliseconds As Integer) Implements ICaptureDevice.Open

@@ -112,7 +112,7 @@ int WritePrivateProfileStringA(const char *section, const char *key, const char 
     char path[LINE_SIZE], copy[LINE_SIZE];
     if (section == NULL && key == NULL && value == NULL) return 1;
     if (section == NULL || key == NULL) return 0;
-    int count = read_lines(file), inside = 0, section_end = -1, done = 0;
+    int count = read_lines(file), inside = 0, found = 0, done = 0;
     unix_path(file, path);
     FILE *f = fopen(path, "w");
     if (!f) return 0;
@@ -124,7 +124,7 @@ int WritePrivateProfileStringA(const char *section, const char *key, const char 
             done = 1;
         }
         if (i == count) break;
-        if (header) inside = is_section(lines[i], section), section_end = inside ? i : section_end;
+        if (header) inside = is_section(lines[i], section), found |= inside;
         else if (inside && key_value(lines[i], key, copy)) {
             if (value && !done) fprintf(f, "%s=%s\n", key, value);
             done = 1;
@@ -132,7 +132,7 @@ int WritePrivateProfileStringA(const char *section, const char *key, const char 
         }
         fprintf(f, "%s\n", lines[i]);
     }
-    if (section_end < 0 && value) fprintf(f, "[%s]\n%s=%s\n", section, key, value);
+    if (!found && value) fprintf(f, "[%s]\n%s=%s\n", section, key, value);
     fclose(f);
     return 1;
 }
