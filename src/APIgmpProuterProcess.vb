@@ -409,7 +409,7 @@ Public Class APIgmpProuterProcess
             If IPv4.Protocol = ProtocolType.Igmp Then
 
                 ' Retrieve the IP encapsulated IGMP Packet and relative information
-                IGMPv2 = CType(ReceivedPacket.Extract(Of IGMPv2Packet)(), IGMPv2Packet)
+                IGMPv2 = New IGMPv2Packet(IPv4.PayloadPacket.BytesSegment)
                 IgmpGroup = IGMPv2.GroupAddress.ToString
                 IgmpSourceIp = IPv4.SourceAddress.ToString
 
@@ -552,7 +552,7 @@ Public Class APIgmpProuterProcess
             If IPv4.Protocol = ProtocolType.Igmp Then
 
                 ' Retrieve the IP encapsulated IGMP Packet and relative information
-                IGMPv2 = CType(ReceivedPacket.Extract(Of IGMPv2Packet)(), IGMPv2Packet)
+                IGMPv2 = New IGMPv2Packet(IPv4.PayloadPacket.BytesSegment)
                 IgmpGroup = IGMPv2.GroupAddress.ToString
                 IgmpSourceIp = IPv4.SourceAddress.ToString
 

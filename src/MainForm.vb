@@ -296,6 +296,7 @@ Public Class MainForm
     ''' </summary>
     Private Sub ThisFormStartRouter()
         MyIgmpRouterProcessThread = New System.Threading.Thread(AddressOf MyIgmpRouterProcess.StartRouter)
+        MyIgmpRouterProcessThread.IsBackground = True
         MyIgmpRouterProcessThread.Start()
         StartButton.Enabled = False
         StopButton.Enabled = True

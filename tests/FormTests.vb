@@ -43,7 +43,9 @@ Public Class FormTests
         Assert.Contains("Flag=-1", File.ReadAllText(IniFile))
         Assert.True(Ini.GetBoolean(IniFile, "Main", "Flag", False))
         Assert.Equal("Default", Ini.GetString(IniFile, "Main", "Missing", "Default"))
-        Assert.Equal(7, Ini.GetInteger(IniFile, "Main", "Name", 7))
+        ' A value with no leading number reads as 0, as Windows reads it; a missing key as the default.
+        Assert.Equal(0, Ini.GetInteger(IniFile, "[Main]", "Name", 7))
+        Assert.Equal(7, Ini.GetInteger(IniFile, "Main", "Missing", 7))
     End Sub
 
     <Fact>
@@ -119,10 +121,10 @@ Public Class FormTests
         r.RouterStatus.PacketReceivedIpTv = 7
         r.RouterStatus.ByteSentUdpLan0 = 5242880
         r.RouterStatus.SubscribedMulticastGroups("239.1.1.1") = "001 203.0.113.2"
-        r.RouterStatus.ClientSubscriptionsTime("239.1.1.1->203.0.113.2") = Now.Ticks.ToString
-        r.RouterStatus.ClientSubscriptionsTime("239.1.1.9->203.0.113.3") = Now.Ticks.ToString & " Expired"
         ' Second 0 refreshes everything whatever the option, so the ticks keep clear of it.
         WaitUntil(Function() Now.Second > 0 And Now.Second < 58, 3000)
+        r.RouterStatus.ClientSubscriptionsTime("239.1.1.1->203.0.113.2") = Now.Ticks.ToString
+        r.RouterStatus.ClientSubscriptionsTime("239.1.1.9->203.0.113.3") = Now.Ticks.ToString & " Expired"
         Tick(Form)
         Assert.Equal("7", Form.LabelReceivedIpTv.Text)
         Assert.Equal("5.00 MB", Form.LabelUDPStreamKb.Text)
@@ -149,6 +151,7 @@ Public Class FormTests
         r.MyLogFlush()
         Form.CheckBoxLog.Checked = False
         r.MyLogStringLN("Line while not logging")
+        r.MyLogFlush()
         Dim Text As String = File.ReadAllText(Path.Combine(LogFolder, "APIgmpProxy-" & Now.ToString("yyyy-MM-dd") & ".log"))
         Assert.Contains("] Line while logging", Text)
         Assert.DoesNotContain("Line while not logging", Text)

@@ -30,6 +30,24 @@ Public Class RouterTests
         Return Relayed(Sent, LanName, IpTvName, "igmp and igmp[0] = " & IgmpType & " and src " & IpTvIp, Milliseconds)
     End Function
 
+    ''' <summary>
+    ''' Waits until interface 1 captures again with the filter that the last Report asked for;
+    ''' while it reopens, the router relays nothing to it.
+    ''' </summary>
+    Private Sub WaitForIpTvFilter(ByVal r As APIgmpProuterProcess)
+        Assert.True(WaitUntil(Function() r.RouterStatus.InterfaceIpTv.Filter = r.RouterStatus.InterfaceIpTvFilterRequested AndAlso r.RouterControl.IsIpTvInterfaceCapturing, 3000))
+    End Sub
+
+    ''' <summary>
+    ''' Turns the window's event log on in a new folder; returns the path of today's file.
+    ''' </summary>
+    Private Function LogTo(ByVal Form As MainForm) As String
+        Dim LogFolder As String = NewFolder()
+        Form.TextBoxLogFolder.Text = LogFolder
+        Form.CheckBoxLog.Checked = True
+        Return IO.Path.Combine(LogFolder, "APIgmpProxy-" & Now.ToString("yyyy-MM-dd") & ".log")
+    End Function
+
     <Fact>
     Public Sub StartAndStopRouter()
         Dim Form As MainForm = StartedForm()
@@ -45,7 +63,7 @@ Public Class RouterTests
     End Sub
 
     <Fact>
-    Public Sub SavedAutostartStartsTheRouterMinimized()
+    Public Sub SavedAutostartStartsTheRouter()
         MakeInterfaces()
         Dim Folder As String = NewFolder()
         Dim Form As MainForm = ShowForm(Folder)
@@ -83,6 +101,7 @@ Public Class RouterTests
         Assert.Equal(Mac(IpTvName), Out.SourceHardwareAddress)
         Assert.Equal("001 " & Client, r.RouterStatus.SubscribedMulticastGroups(Group))
         Assert.Contains(Group, r.RouterStatus.InterfaceIpTvFilterRequested)
+        WaitForIpTvFilter(r)
         Assert.NotNull(RelayedToIpTv(IgmpFrame(LanName & "peer", Client, Group, &H17, Group), "0x17", 3000))
         Assert.Null(r.RouterStatus.SubscribedMulticastGroups(Group))
         Assert.EndsWith("SelfRemoved", r.RouterStatus.ClientSubscriptionsTime(Group & "->" & Client))
@@ -95,13 +114,29 @@ Public Class RouterTests
         Dim r As APIgmpProuterProcess = Router(Form)
         ' With two groups the filter names both, as "dst host A or B".
         Assert.NotNull(RelayedToIpTv(Report(Group), "0x16", 3000))
+        WaitForIpTvFilter(r)
         Assert.NotNull(RelayedToIpTv(Report("239.1.1.2"), "0x16", 3000))
-        Assert.True(WaitUntil(Function() r.RouterStatus.InterfaceIpTv.Filter.Contains("239.1.1.2"), 3000))
+        WaitForIpTvFilter(r)
         Dim Out As EthernetPacket = Relayed(Frame(IpTvName & "peer", "198.51.100.2", "239.1.1.2", ProtocolType.Udp, New Byte(99) {}), IpTvName, LanName, "udp", 3000)
         Assert.NotNull(Out)
         Assert.Equal("239.1.1.2", Out.Extract(Of IPv4Packet)().DestinationAddress.ToString)
         Assert.Equal(1UL, r.RouterStatus.PacketSentUdpLan0)
         Assert.Equal(142UL, r.RouterStatus.ByteSentUdpLan0)
+        StopForm(Form)
+    End Sub
+
+    <Fact>
+    Public Sub IgmpV3ReportIsIgnoredAndTheRouterKeepsRelaying()
+        Dim Form As MainForm = StartedForm()
+        Dim r As APIgmpProuterProcess = Router(Form)
+        Dim LogFile As String = LogTo(Form)
+        ' An IGMPv3 Report (type 0x22) with one record for the group.
+        Dim V3 As Byte() = {&H22, 0, 0, 0, 0, 0, 0, 1, 4, 0, 0, 0, 239, 1, 1, 1}
+        Assert.Null(Relayed(Frame(LanName & "peer", Client, Group, ProtocolType.Igmp, V3), LanName, IpTvName, "igmp and src " & IpTvIp, 1500))
+        Assert.True(r.RouterControl.RouterIsRunning)
+        Assert.NotNull(RelayedToIpTv(Report(Group), "0x16", 3000))
+        r.MyLogFlush()
+        Assert.Contains("Ignored: WRONG IGMP version (is it 3 ?) on Lan0 interface from " & Client, IO.File.ReadAllText(LogFile))
         StopForm(Form)
     End Sub
 
@@ -136,11 +171,8 @@ Public Class RouterTests
     Public Sub RouterRestartsWithoutQueriesAndKeepsRelaying()
         Dim Form As MainForm = StartedForm()
         Dim r As APIgmpProuterProcess = Router(Form)
-        Dim LogFolder As String = NewFolder()
-        Form.TextBoxLogFolder.Text = LogFolder
-        Form.CheckBoxLog.Checked = True
+        Dim LogFile As String = LogTo(Form)
         r.RouterStatus.RouterRestartTimeout = 2
-        Dim LogFile As String = IO.Path.Combine(LogFolder, "APIgmpProxy-" & Now.ToString("yyyy-MM-dd") & ".log")
         Assert.True(WaitUntil(Function()
                                   r.MyLogFlush()
                                   Return IO.File.Exists(LogFile) AndAlso IO.File.ReadAllText(LogFile).Contains("Info : Router Restart Complete.")

@@ -101,7 +101,7 @@ Friend Module LibPcap
     Friend Declare Function pcap_geterr Lib "libpcap.so.0.8" (ByVal Handle As IntPtr) As IntPtr
     Friend Declare Function pcap_next_ex Lib "libpcap.so.0.8" (ByVal Handle As IntPtr, ByRef Header As IntPtr, ByRef Data As IntPtr) As Integer
     Friend Declare Function pcap_sendpacket Lib "libpcap.so.0.8" (ByVal Handle As IntPtr, ByVal Buffer As Byte(), ByVal Size As Integer) As Integer
-    Friend Declare Sub pcap_breakloop Lib "libpcap.so.0.8" (ByVal Handle As IntPtr)
+    Friend Declare Function pcap_setnonblock Lib "libpcap.so.0.8" (ByVal Handle As IntPtr, ByVal NonBlock As Integer, ByVal ErrBuf As StringBuilder) As Integer
     Friend Declare Sub pcap_close Lib "libpcap.so.0.8" (ByVal Handle As IntPtr)
 End Module
 
@@ -153,6 +153,9 @@ Namespace WinPcap
             Handle = pcap_open_live(Name, 65536, If(Mode = DeviceMode.Promiscuous, 1, 0), ReadTimeoutMilliseconds, ErrBuf)
             If Handle = IntPtr.Zero Then Throw New Exception(ErrBuf.ToString)
             LinkType = CType(pcap_datalink(Handle), PacketDotNet.LinkLayers)
+            ' On Linux a blocking read can wait past the read timeout while nothing arrives, which
+            ' would keep the capture thread from ever ending; CaptureLoop polls instead.
+            pcap_setnonblock(Handle, 1, ErrBuf)
         End Sub
 
         ''' <summary>
@@ -186,21 +189,20 @@ Namespace WinPcap
 
         Public Sub StopCapture() Implements ICaptureDevice.StopCapture
             Capturing = False
-            ' Wakes pcap_next_ex, which on Linux can wait past the read timeout when nothing arrives.
-            pcap_breakloop(Handle)
             If Not IsNothing(CaptureThread) Then CaptureThread.Join()
             CaptureThread = Nothing
         End Sub
 
         ''' <summary>
-        ''' Reads with pcap_next_ex until StopCapture breaks the loop. pcap_pkthdr holds a timeval,
-        ''' then caplen.
+        ''' Reads with pcap_next_ex until StopCapture clears Capturing, sleeping while nothing waits.
+        ''' pcap_pkthdr holds a timeval, then caplen.
         ''' </summary>
         Private Sub CaptureLoop()
             Dim Header, Data As IntPtr
             Do While Capturing
                 Dim Result As Integer = pcap_next_ex(Handle, Header, Data)
                 If Result < 0 Then Exit Do
+                If Result = 0 Then Thread.Sleep(10)
                 If Result = 1 AndAlso Capturing Then
                     Dim Bytes(Marshal.ReadInt32(Header, 2 * IntPtr.Size) - 1) As Byte
                     Marshal.Copy(Data, Bytes, 0, Bytes.Length)

@@ -102,7 +102,7 @@ int GetPrivateProfileIntA(const char *section, const char *key, int def, const c
     const char *value = find_value(section, key, file, copy);
     if (!value) return def;
     long number = strtol(value, &end, 10);
-    return end == value ? def : (int)number;
+    return end == value ? 0 : (int)number;
 }
 
 /* Sets key=value in section, creating the file, section and key as needed; a null value removes
