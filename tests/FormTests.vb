@@ -144,15 +144,13 @@ Public Class FormTests
     Public Sub LogLinesGoToTheDayFileOnlyWhileLogging()
         Dim Form As MainForm = ShowForm(NewFolder())
         Dim r As APIgmpProuterProcess = Router(Form)
-        Dim LogFolder As String = NewFolder()
-        Form.TextBoxLogFolder.Text = LogFolder
-        Form.CheckBoxLog.Checked = True
+        Dim LogFile As String = LogTo(Form)
         r.MyLogStringLN("Line while logging")
         r.MyLogFlush()
         Form.CheckBoxLog.Checked = False
         r.MyLogStringLN("Line while not logging")
         r.MyLogFlush()
-        Dim Text As String = File.ReadAllText(Path.Combine(LogFolder, "APIgmpProxy-" & Now.ToString("yyyy-MM-dd") & ".log"))
+        Dim Text As String = File.ReadAllText(LogFile)
         Assert.Contains("] Line while logging", Text)
         Assert.DoesNotContain("Line while not logging", Text)
         Form.Close()

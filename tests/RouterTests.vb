@@ -38,16 +38,6 @@ Public Class RouterTests
         Assert.True(WaitUntil(Function() r.RouterStatus.InterfaceIpTv.Filter = r.RouterStatus.InterfaceIpTvFilterRequested AndAlso r.RouterControl.IsIpTvInterfaceCapturing, 3000))
     End Sub
 
-    ''' <summary>
-    ''' Turns the window's event log on in a new folder; returns the path of today's file.
-    ''' </summary>
-    Private Function LogTo(ByVal Form As MainForm) As String
-        Dim LogFolder As String = NewFolder()
-        Form.TextBoxLogFolder.Text = LogFolder
-        Form.CheckBoxLog.Checked = True
-        Return IO.Path.Combine(LogFolder, "APIgmpProxy-" & Now.ToString("yyyy-MM-dd") & ".log")
-    End Function
-
     <Fact>
     Public Sub StartAndStopRouter()
         Dim Form As MainForm = StartedForm()

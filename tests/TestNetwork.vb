@@ -141,6 +141,16 @@ Module TestNetwork
     End Function
 
     ''' <summary>
+    ''' Turns the window's event log on in a new folder; returns the path of today's file.
+    ''' </summary>
+    Public Function LogTo(ByVal Form As MainForm) As String
+        Dim LogFolder As String = NewFolder()
+        Form.TextBoxLogFolder.Text = LogFolder
+        Form.CheckBoxLog.Checked = True
+        Return IO.Path.Combine(LogFolder, "APIgmpProxy-" & Now.ToString("yyyy-MM-dd") & ".log")
+    End Function
+
+    ''' <summary>
     ''' A main window shown as the program shows it, with the config folder given in the registry.
     ''' </summary>
     Public Function ShowForm(ByVal ConfigFolder As String) As MainForm
