@@ -84,6 +84,7 @@ Public Class APIgmpProuterProcess
     Private HistoryPointer As Integer                                                ' index used for bandwidth usage measures
     Private GlobalReadTimeoutMilliseconds As Integer = 1000                          ' read timeout used when opening the capture devices
     Private LogCriticalBlock As New Mutex                                            ' used for bracketing log section in order to avoid file corruption
+    Private IdentificationLock As New Object                                         ' used for bracketing the PacketIdentification update, which both capture threads make
 #End Region
 
     Public Sub New()
@@ -128,6 +129,7 @@ Public Class APIgmpProuterProcess
             ' missing. Anything below 2 is treated as failure.
             MyLogStringLN("Error opening network interfaces, router cannot start")
             RouterControl.Message = "Error opening network interfaces, router cannot start"
+            RouterControl.RouterIsRunning = False
             Exit Sub
         End If
 
@@ -268,37 +270,43 @@ Public Class APIgmpProuterProcess
         Dim CurrentDescription As String
 
 
-        ' Read the input from the config file for IpTv interface (which is a string of numbers and names separated by 'blank' chars); and retrieve the two addresses strings
-        CurrentDescription = RouterStatus.InterfaceIpTvDescription.Replace("  ", " ")
-        ' Repeats until only single blanks remain, so Split yields no empty tokens between fields.
-        Do While CurrentDescription.Contains("  ")
-            CurrentDescription = CurrentDescription.Replace("  ", " ")
-        Loop
-        Dim temp As String() = CurrentDescription.Split(New [Char]() {" "c})
+        Try
+            ' Read the input from the config file for IpTv interface (which is a string of numbers and names separated by 'blank' chars); and retrieve the two addresses strings
+            CurrentDescription = RouterStatus.InterfaceIpTvDescription.Replace("  ", " ")
+            ' Repeats until only single blanks remain, so Split yields no empty tokens between fields.
+            Do While CurrentDescription.Contains("  ")
+                CurrentDescription = CurrentDescription.Replace("  ", " ")
+            Loop
+            Dim temp As String() = CurrentDescription.Split(New [Char]() {" "c})
 
-        ' and convert it to IpAddress and PhysicalAddress format in order to use both
-        RouterStatus.IPAddresStringIpTv = temp(0)
-        ' The description must start with an IPv4 address and a hardware address. Parse throws on
-        ' a malformed address, and with a single token temp(1) fails.
-        RouterStatus.IPAddresIpTv = IPAddress.Parse(RouterStatus.IPAddresStringIpTv)
-        RouterStatus.HWAddresStringIpTv = temp(1).ToUpper
-        ' PhysicalAddress.Parse accepts dash separated or plain hex digits, hence colons are
-        ' turned into dashes.
-        RouterStatus.HWAddresIpTv = PhysicalAddress.Parse(RouterStatus.HWAddresStringIpTv.Replace(":", "-"))
+            ' and convert it to IpAddress and PhysicalAddress format in order to use both
+            RouterStatus.IPAddresStringIpTv = temp(0)
+            ' The description must start with an IPv4 address and a hardware address. Parse throws on
+            ' a malformed address, and with a single token temp(1) fails; the Catch below returns 0.
+            RouterStatus.IPAddresIpTv = IPAddress.Parse(RouterStatus.IPAddresStringIpTv)
+            RouterStatus.HWAddresStringIpTv = temp(1).ToUpper
+            ' PhysicalAddress.Parse accepts dash separated or plain hex digits, hence colons are
+            ' turned into dashes.
+            RouterStatus.HWAddresIpTv = PhysicalAddress.Parse(RouterStatus.HWAddresStringIpTv.Replace(":", "-"))
 
 
-        ' Read the input from the config file for Lan0 interface (which is a string of numbers and names separated by 'blank' chars); and retrieve the two addresses strings
-        CurrentDescription = RouterStatus.InterfaceLan0Description.Replace("  ", " ")
-        Do While CurrentDescription.Contains("  ")
-            CurrentDescription = CurrentDescription.Replace("  ", " ")
-        Loop
-        temp = CurrentDescription.Split(New [Char]() {" "c})
+            ' Read the input from the config file for Lan0 interface (which is a string of numbers and names separated by 'blank' chars); and retrieve the two addresses strings
+            CurrentDescription = RouterStatus.InterfaceLan0Description.Replace("  ", " ")
+            Do While CurrentDescription.Contains("  ")
+                CurrentDescription = CurrentDescription.Replace("  ", " ")
+            Loop
+            temp = CurrentDescription.Split(New [Char]() {" "c})
 
-        ' and convert it to IpAddress and PhysicalAddress format in order to use both
-        RouterStatus.IPAddresStringLan0 = temp(0)
-        RouterStatus.IPAddresLan0 = IPAddress.Parse(RouterStatus.IPAddresStringLan0)
-        RouterStatus.HWAddresStringLan0 = temp(1).ToUpper
-        RouterStatus.HWAddresLan0 = PhysicalAddress.Parse(RouterStatus.HWAddresStringLan0.Replace(":", "-"))
+            ' and convert it to IpAddress and PhysicalAddress format in order to use both
+            RouterStatus.IPAddresStringLan0 = temp(0)
+            RouterStatus.IPAddresLan0 = IPAddress.Parse(RouterStatus.IPAddresStringLan0)
+            RouterStatus.HWAddresStringLan0 = temp(1).ToUpper
+            RouterStatus.HWAddresLan0 = PhysicalAddress.Parse(RouterStatus.HWAddresStringLan0.Replace(":", "-"))
+        Catch ex As Exception
+            ' A description that is not an IP and a hardware address, such as the combo's prompt,
+            ' finds no interface.
+            Return 0
+        End Try
 
 
         ' now we compare the list of network interfaces present on the machine we're running this on ...
@@ -429,14 +437,16 @@ Public Class APIgmpProuterProcess
                     IPv4.SourceAddress = RouterStatus.IPAddresLan0
 
                     ' we have to update identification number to make the checksum work
-                    PacketIdentification = PacketIdentification + 1
-                    ' The Id runs 1..65534 and wraps back to 1. The reset also keeps the increment
-                    ' from exceeding the UInt16 range.
-                    If PacketIdentification = 65535 Then PacketIdentification = 1
-                    ' Source address and Id both lie in the IP header, which is covered by the
-                    ' checksum recomputed next. The IGMP checksum covers only the IGMP message, so
-                    ' it stays valid.
-                    IPv4.Id = PacketIdentification
+                    SyncLock IdentificationLock
+                        PacketIdentification = PacketIdentification + 1
+                        ' The Id runs 1..65534 and wraps back to 1. The reset also keeps the increment
+                        ' from exceeding the UInt16 range.
+                        If PacketIdentification = 65535 Then PacketIdentification = 1
+                        ' Source address and Id both lie in the IP header, which is covered by the
+                        ' checksum recomputed next. The IGMP checksum covers only the IGMP message, so
+                        ' it stays valid.
+                        IPv4.Id = PacketIdentification
+                    End SyncLock
 
                     ' Recalculate checksums
                     IPv4.UpdateIPChecksum()
@@ -492,11 +502,13 @@ Public Class APIgmpProuterProcess
 
                     ' we leave the source addresses untouched, we only update the identification and checksum
                     ' we have to update identification number to make the checksum work
-                    PacketIdentification = PacketIdentification + 1
-                    If PacketIdentification = 65535 Then PacketIdentification = 1
-                    ' The UDP checksum covers the addresses, protocol and length but not the Id,
-                    ' so changing the Id leaves it valid.
-                    IPv4.Id = PacketIdentification
+                    SyncLock IdentificationLock
+                        PacketIdentification = PacketIdentification + 1
+                        If PacketIdentification = 65535 Then PacketIdentification = 1
+                        ' The UDP checksum covers the addresses, protocol and length but not the Id,
+                        ' so changing the Id leaves it valid.
+                        IPv4.Id = PacketIdentification
+                    End SyncLock
 
                     ' Recalculate checksums
                     IPv4.UpdateIPChecksum()
@@ -581,7 +593,7 @@ Public Class APIgmpProuterProcess
                         If IsNothing(RouterStatus.SubscribedMulticastGroups(IgmpGroup)) Then
                             ' we have a Group no subscription seen yet on this group, lets record this as first client subscribing to it
                             RouterStatus.SubscribedMulticastGroups(IgmpGroup) = "001 " & IgmpSourceIp
-                        ElseIf Not RouterStatus.SubscribedMulticastGroups(IgmpGroup).Contains(IgmpSourceIp) Then
+                        ElseIf Not (RouterStatus.SubscribedMulticastGroups(IgmpGroup) & " ").Contains(" " & IgmpSourceIp & " ") Then
                             ' only if a new client gets really added we should increase the counter and record it appropriately
                             ' first extract how many Contributing clients to this group we already have
                             Dim StringPart As String = RouterStatus.SubscribedMulticastGroups(IgmpGroup).Substring(3)
@@ -598,9 +610,11 @@ Public Class APIgmpProuterProcess
                         IPv4.SourceAddress = RouterStatus.IPAddresIpTv
 
                         ' we have to update identification number to make the checksum work
-                        PacketIdentification = PacketIdentification + 1
-                        If PacketIdentification = 65535 Then PacketIdentification = 1
-                        IPv4.Id = PacketIdentification
+                        SyncLock IdentificationLock
+                            PacketIdentification = PacketIdentification + 1
+                            If PacketIdentification = 65535 Then PacketIdentification = 1
+                            IPv4.Id = PacketIdentification
+                        End SyncLock
 
                         ' Recalculate checksums
                         IPv4.UpdateIPChecksum()
@@ -641,13 +655,14 @@ Public Class APIgmpProuterProcess
                         RouterStatus.PacketLeaveRequest = RouterStatus.PacketLeaveRequest + 1
                         CriticalBlockEnter()
 
-                        ' let's see if we have this group within our list ...
-                        If Not IsNothing(RouterStatus.SubscribedMulticastGroups(IgmpGroup)) Then
+                        ' let's see if we have this group, with this client, within our list ...
+                        If Not IsNothing(RouterStatus.SubscribedMulticastGroups(IgmpGroup)) AndAlso (RouterStatus.SubscribedMulticastGroups(IgmpGroup) & " ").Contains(" " & IgmpSourceIp & " ") Then
                             ' ok we have something for this group, what's inside it?
                             ' first extract how many Contributing clients to this group we already have
-                            Dim StringPart As String = RouterStatus.SubscribedMulticastGroups(IgmpGroup).Substring(3)
+                            Dim StringPart As String = RouterStatus.SubscribedMulticastGroups(IgmpGroup).Substring(3) & " "
                             Dim NumberPart As Integer = CInt(RouterStatus.SubscribedMulticastGroups(IgmpGroup).Substring(0, 3))
-                            RouterStatus.SubscribedMulticastGroups(IgmpGroup) = (NumberPart - 1).ToString("000") & StringPart.Replace(" " & IgmpSourceIp, "")
+                            ' Only the whole address is removed, so "203.0.113.20" stays when "203.0.113.2" leaves.
+                            RouterStatus.SubscribedMulticastGroups(IgmpGroup) = (NumberPart - 1).ToString("000") & StringPart.Replace(" " & IgmpSourceIp & " ", " ").TrimEnd()
                             ' remove the group if the last client requesting it leaves (the string is just "000")
                             If RouterStatus.SubscribedMulticastGroups(IgmpGroup) = "000" Then RouterStatus.SubscribedMulticastGroups.Remove(IgmpGroup)
                         End If
@@ -665,9 +680,11 @@ Public Class APIgmpProuterProcess
                         IPv4.SourceAddress = RouterStatus.IPAddresIpTv
 
                         ' we have to update identification number to make the checksum work
-                        PacketIdentification = PacketIdentification + 1
-                        If PacketIdentification = 65535 Then PacketIdentification = 1
-                        IPv4.Id = PacketIdentification
+                        SyncLock IdentificationLock
+                            PacketIdentification = PacketIdentification + 1
+                            If PacketIdentification = 65535 Then PacketIdentification = 1
+                            IPv4.Id = PacketIdentification
+                        End SyncLock
 
                         ' Recalculate checksums
                         IPv4.UpdateIPChecksum()
@@ -740,12 +757,13 @@ Public Class APIgmpProuterProcess
     End Function
 
 
-    Private Function CalculateIgmpCheckSum(ByVal SomeBytes() As Byte) As UInt16
+    Private Function CalculateIgmpCheckSum(ByVal SomeBytes() As Byte) As Int16
         ' the ones complement sum is calculated using the PacketDotNet library, then its two bytes are swapped
         Dim WorkerVariable As Integer = Utils.ChecksumUtils.OnesComplementSum(SomeBytes, 0, SomeBytes.Length)
         ' Swaps the two bytes. For 4660 (0x1234): Fix(4660 / 256) = 18 and the remainder is 52, so
         ' the result is 18 + 256 * 52 = 13330 (0x3412).
         WorkerVariable = CInt(Fix(WorkerVariable / 256) + (256 * (WorkerVariable - Fix(WorkerVariable / 256) * (256))))
+        ' Returned as Int16, the type of IGMPv2Packet.Checksum, so values from 32768 go below zero.
         If WorkerVariable >= 32768 Then WorkerVariable = WorkerVariable - 65536
         Return WorkerVariable
     End Function
@@ -785,74 +803,76 @@ Public Class APIgmpProuterProcess
         ' Runs on the main loop thread. Holding the critical block keeps it from interleaving with
         ' the handlers' Report and Leave updates.
         CriticalBlockEnter()
+        Try
 
-        ' the procedure checks all registered Client<->Group relationships and flags as 'Expired' those where we have not received a membership request refresh for more than 'RouterStatus.MembershipTimeout' seconds
-        For index As Integer = 0 To RouterStatus.SubscribedMulticastGroups.Count - 1
+            ' the procedure checks all registered Client<->Group relationships and flags as 'Expired' those where we have not received a membership request refresh for more than 'RouterStatus.MembershipTimeout' seconds
+            For index As Integer = 0 To RouterStatus.SubscribedMulticastGroups.Count - 1
 
-            ' single clients for a given Group
-            SingleClientList = RouterStatus.SubscribedMulticastGroups(index).Split(New [Char]() {" "c})
+                ' single clients for a given Group
+                SingleClientList = RouterStatus.SubscribedMulticastGroups(index).Split(New [Char]() {" "c})
 
-            ' The first token is the three digit counter. Dotted IPv4 text is never 3 characters
-            ' long, so the length test tells the two apart. SingleClientList is a separate array,
-            ' so rewriting the group string below does not disturb this loop.
-            For counter As Integer = 0 To SingleClientList.Length - 1
-                ' parse each client of the list (the first item is the 3 digit counter, which is skipped)
+                ' The first token is the three digit counter. Dotted IPv4 text is never 3 characters
+                ' long, so the length test tells the two apart. SingleClientList is a separate array,
+                ' so rewriting the group string below does not disturb this loop.
+                For counter As Integer = 0 To SingleClientList.Length - 1
+                    ' parse each client of the list (the first item is the 3 digit counter, which is skipped)
 
-                If SingleClientList(counter).Length <> 3 Then
+                    If SingleClientList(counter).Length <> 3 Then
 
-                    ' entries already flagged ("SelfRemoved" or "Expired") are skipped
-                    If RouterStatus.ClientSubscriptionsTime(RouterStatus.SubscribedMulticastGroups.Keys(index) & "->" & SingleClientList(counter)).Contains(" ") Then Continue For
+                        ' entries already flagged ("SelfRemoved" or "Expired") are skipped
+                        If RouterStatus.ClientSubscriptionsTime(RouterStatus.SubscribedMulticastGroups.Keys(index) & "->" & SingleClientList(counter)).Contains(" ") Then Continue For
 
-                    ' first get the time of the last subscription or renewal
-                    Dim LastRequestTime As DateTime = New DateTime(CType(ULong.Parse(RouterStatus.ClientSubscriptionsTime(RouterStatus.SubscribedMulticastGroups.Keys(index) & "->" & SingleClientList(counter))), Long))
-                    ' A tick is 100 ns, so 10,000,000 ticks make a second. For 60 s the limit is
-                    ' 600,000,000 ticks. Every listed client has a stamp, written under the same
-                    ' lock when it was added. Unflagged stamps hold only digits, so ULong.Parse
-                    ' succeeds.
-                    If Now.Subtract(LastRequestTime).Ticks > (CType(RouterStatus.MembershipTimeout, Long) * 10000000) Then
+                        ' first get the time of the last subscription or renewal
+                        Dim LastRequestTime As DateTime = New DateTime(CType(ULong.Parse(RouterStatus.ClientSubscriptionsTime(RouterStatus.SubscribedMulticastGroups.Keys(index) & "->" & SingleClientList(counter))), Long))
+                        ' A tick is 100 ns, so 10,000,000 ticks make a second. For 60 s the limit is
+                        ' 600,000,000 ticks. Every listed client has a stamp, written under the same
+                        ' lock when it was added. Unflagged stamps hold only digits, so ULong.Parse
+                        ' succeeds.
+                        If Now.Subtract(LastRequestTime).Ticks > (CType(RouterStatus.MembershipTimeout, Long) * 10000000) Then
 
-                        ' If so, we have to invalidate the entry x
-                        RouterStatus.ClientSubscriptionsTime(RouterStatus.SubscribedMulticastGroups.Keys(index) & "->" & SingleClientList(counter)) = RouterStatus.ClientSubscriptionsTime(RouterStatus.SubscribedMulticastGroups.Keys(index) & "->" & SingleClientList(counter)) & " Expired"
-                        RouterStatus.ClientLostRequest = RouterStatus.ClientLostRequest + 1
+                            ' If so, we have to invalidate the entry x
+                            RouterStatus.ClientSubscriptionsTime(RouterStatus.SubscribedMulticastGroups.Keys(index) & "->" & SingleClientList(counter)) = RouterStatus.ClientSubscriptionsTime(RouterStatus.SubscribedMulticastGroups.Keys(index) & "->" & SingleClientList(counter)) & " Expired"
+                            RouterStatus.ClientLostRequest = RouterStatus.ClientLostRequest + 1
 
-                        ' if expired -> remove the client from the group as well (and decrease its counter)
-                        ' this part is as per the code on the Membership Leaving to update requests cancel ..
-                        If Not IsNothing(RouterStatus.SubscribedMulticastGroups(RouterStatus.SubscribedMulticastGroups.Keys(index))) Then
-                            ' ok we have something for this group, let's remove the client and recalculate the number
-                            Dim StringPart As String = RouterStatus.SubscribedMulticastGroups(RouterStatus.SubscribedMulticastGroups.Keys(index)).Substring(3)
-                            Dim NumberPart As Integer = CInt(RouterStatus.SubscribedMulticastGroups(RouterStatus.SubscribedMulticastGroups.Keys(index)).Substring(0, 3))
-                            ' Same string edit as for a LeaveGroup request.
-                            RouterStatus.SubscribedMulticastGroups(RouterStatus.SubscribedMulticastGroups.Keys(index)) = (NumberPart - 1).ToString("000") & StringPart.Replace(" " & SingleClientList(counter), "")
-                            ' remove the group if the last client requesting it leaves (the string is just "000")
-                            If RouterStatus.SubscribedMulticastGroups(RouterStatus.SubscribedMulticastGroups.Keys(index)) = "000" Then
-                                ' the Group is removed, therefore we stop looping over the collection
-                                RouterStatus.SubscribedMulticastGroups.Remove(RouterStatus.SubscribedMulticastGroups.Keys(index))
-                                ' After Remove the indices shift and Count shrinks, while the For
-                                ' bounds were fixed at entry. Both loops therefore stop here, and
-                                ' the remaining groups wait for the next pass.
-                                UpToDate = True
+                            ' if expired -> remove the client from the group as well (and decrease its counter)
+                            ' this part is as per the code on the Membership Leaving to update requests cancel ..
+                            If Not IsNothing(RouterStatus.SubscribedMulticastGroups(RouterStatus.SubscribedMulticastGroups.Keys(index))) Then
+                                ' ok we have something for this group, let's remove the client and recalculate the number
+                                Dim StringPart As String = RouterStatus.SubscribedMulticastGroups(RouterStatus.SubscribedMulticastGroups.Keys(index)).Substring(3) & " "
+                                Dim NumberPart As Integer = CInt(RouterStatus.SubscribedMulticastGroups(RouterStatus.SubscribedMulticastGroups.Keys(index)).Substring(0, 3))
+                                ' Same string edit as for a LeaveGroup request.
+                                RouterStatus.SubscribedMulticastGroups(RouterStatus.SubscribedMulticastGroups.Keys(index)) = (NumberPart - 1).ToString("000") & StringPart.Replace(" " & SingleClientList(counter) & " ", " ").TrimEnd()
+                                ' remove the group if the last client requesting it leaves (the string is just "000")
+                                If RouterStatus.SubscribedMulticastGroups(RouterStatus.SubscribedMulticastGroups.Keys(index)) = "000" Then
+                                    ' the Group is removed, therefore we stop looping over the collection
+                                    RouterStatus.SubscribedMulticastGroups.Remove(RouterStatus.SubscribedMulticastGroups.Keys(index))
+                                    ' After Remove the indices shift and Count shrinks, while the For
+                                    ' bounds were fixed at entry. Both loops therefore stop here, and
+                                    ' the remaining groups wait for the next pass.
+                                    UpToDate = True
+                                End If
                             End If
+
                         End If
+
+                        ' A) if a group has been deleted we break out of the Single client "for" loop
+                        If UpToDate Then Exit For
 
                     End If
 
-                    ' A) if a group has been deleted we break out of the Single client "for" loop
-                    If UpToDate Then Exit For
+                Next
 
-                End If
+                ' B) and in that case we break out of the groups "for" loop too
+                If UpToDate Then Exit For
 
             Next
 
-            ' B) and in that case we break out of the groups "for" loop too
-            If UpToDate Then Exit For
-
-        Next
-
-        ' let's Adapt the IpTV Capture Mode
-        SetInterfaceIpTvFilterAndCaptureMode()
-
-        ' Every exit path of this method passes here, so the lock is always released.
-        CriticalBlockExit()
+            ' let's Adapt the IpTV Capture Mode
+            SetInterfaceIpTvFilterAndCaptureMode()
+        Finally
+            ' Every exit path of this method passes here, an exception too, so the lock is always released.
+            CriticalBlockExit()
+        End Try
 
     End Sub
 

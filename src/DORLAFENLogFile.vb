@@ -80,7 +80,7 @@ Friend Class DORLAFENLogFile
         Try
             ' If the open above failed, MyStream is still Nothing and the resulting exception
             ' is handled by this Catch.
-            MyStream.Write(FileOpenByteBuffer, 0, A.Length)
+            MyStream.Write(FileOpenByteBuffer, 0, FileOpenByteBuffer.Length)
         Catch ex As Exception
             If Not IgnoreWriteErrors Then
                 MsgBox("Error writing to log file : """ & m_FileName & """", _

@@ -200,10 +200,10 @@ Public Class DORLAFENIniFile
         Section = Section.Replace("[", "-")
         Section = Section.Replace("]", "-")
 
-        ' CInt(True) is -1, so True is stored as "-1" and False as "0". GetBoolean reads back
-        ' any nonzero value as True.
+        ' True is stored as "1" and False as "0". The profile API reads a value below zero as 0,
+        ' so CInt(True), -1, would read back as False.
         WriteString(Filename, Section, Key, _
-                CStr(CInt(Value)))
+                CStr(-CInt(Value)))
 
         Flush(Filename)
     End Sub

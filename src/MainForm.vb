@@ -178,7 +178,8 @@ Public Class MainForm
         IniFile.WriteBoolean(InifileLocation, "APIgmpProxy", "log", CheckBoxLog.Checked)
 
         'Imposta il timeout della sottoscrizione dopo essersi assicurati che sia tra 30 e 60000
-        Timeout = CType(TextBoxSubscriptionTimeout.Text, Integer)
+        ' Text that is not a whole number leaves Timeout at 0, so it gets the default below.
+        Integer.TryParse(TextBoxSubscriptionTimeout.Text, Timeout)
         ' Out-of-range values are replaced by 120 in the file and in the router, but the text box
         ' keeps what the user typed.
         If (Timeout > 30 And Timeout < 60000) Then
@@ -207,7 +208,7 @@ Public Class MainForm
         End If
 
         'Imposta il timeout di riavvio del router dopo essersi assicurati che sia tra 121 e 100000
-        Timeout = CType(TextBoxRouterRestartTimeout.Text, Integer)
+        Integer.TryParse(TextBoxRouterRestartTimeout.Text, Timeout)
         ' Same exclusive bounds as in LoadSettings. The fallback value is 1800.
         If (Timeout > 121 And Timeout < 100000) Then
             IniFile.WriteString(InifileLocation, "APIgmpProxy", "RouterRestartTimeout", TextBoxRouterRestartTimeout.Text)
@@ -397,7 +398,8 @@ Public Class MainForm
                 ' parentheses.
                 If ExpirationDate.Length = 1 Then
                     'Se c'è un solo valore siamo nel caso di sottoscrizione
-                    TimeInterval = CType(TextBoxSubscriptionTimeout.Text, Integer) - DateTime.Now.Subtract(New DateTime(UInt64.Parse(ExpirationDate(0)))).TotalSeconds
+                    ' Val reads text that is no number as 0 where a cast would throw while the lock is held.
+                    TimeInterval = Val(TextBoxSubscriptionTimeout.Text) - DateTime.Now.Subtract(New DateTime(UInt64.Parse(ExpirationDate(0)))).TotalSeconds
                     If TimeInterval > 0 Then
                         Subscriptions = Subscriptions & key & " in " & TimeInterval.ToString("0") & " seconds" & vbCrLf
                     Else

@@ -40,7 +40,7 @@ Public Class FormTests
         Assert.Contains("[-Main-]", File.ReadAllText(IniFile))
         Assert.Equal("Value", Ini.GetString(IniFile, "[main]", "name", "Default"))
         Ini.WriteBoolean(IniFile, "Main", "Flag", True)
-        Assert.Contains("Flag=-1", File.ReadAllText(IniFile))
+        Assert.Contains("Flag=1", File.ReadAllText(IniFile))
         Assert.True(Ini.GetBoolean(IniFile, "Main", "Flag", False))
         Assert.Equal("Default", Ini.GetString(IniFile, "Main", "Missing", "Default"))
         ' A value with no leading number reads as 0, as Windows reads it; a missing key as the default.
@@ -96,6 +96,15 @@ Public Class FormTests
         Assert.Contains("SubscriptionTimeout=120", Saved)
         Assert.Contains("RouterRestartTimeout=1800", Saved)
         Assert.Equal(120, Router(Form).RouterStatus.MembershipTimeout)
+        ' A timeout that is no number gets the default too, and the rest is still saved.
+        Form.TextBoxSubscriptionTimeout.Text = "abc"
+        Form.TextBoxRouterRestartTimeout.Text = "600"
+        Clicker = OkClicker(Form)
+        Form.Button1.PerformClick()
+        Clicker.Stop()
+        Saved = File.ReadAllText(Path.Combine(Folder, "APIgmpProxy.ini"))
+        Assert.Contains("SubscriptionTimeout=120", Saved)
+        Assert.Contains("RouterRestartTimeout=600", Saved)
         Form.Close()
     End Sub
 
@@ -137,6 +146,11 @@ Public Class FormTests
         r.RouterStatus.PacketReceivedIpTv = 8
         Tick(Form)
         Assert.Equal("7", Form.LabelReceivedIpTv.Text)
+        ' A cleared timeout box still lets the table be shown.
+        Form.TextBoxSubscriptionTimeout.Text = ""
+        Form.CheckBoxFullUpdate.Checked = False
+        Tick(Form)
+        Assert.Equal("8", Form.LabelReceivedIpTv.Text)
         Form.Close()
     End Sub
 
@@ -146,12 +160,14 @@ Public Class FormTests
         Dim r As APIgmpProuterProcess = Router(Form)
         Dim LogFile As String = LogTo(Form)
         r.MyLogStringLN("Line while logging")
+        r.MyLogStringLN("Größe")
         r.MyLogFlush()
         Form.CheckBoxLog.Checked = False
         r.MyLogStringLN("Line while not logging")
         r.MyLogFlush()
         Dim Text As String = File.ReadAllText(LogFile)
         Assert.Contains("] Line while logging", Text)
+        Assert.Contains("] Größe" & vbCrLf, Text)
         Assert.DoesNotContain("Line while not logging", Text)
         Form.Close()
     End Sub

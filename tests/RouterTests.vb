@@ -40,6 +40,12 @@ Public Class RouterTests
 
     <Fact>
     Public Sub StartAndStopRouter()
+        ' Started with the prompt still chosen, the router says it cannot start.
+        MakeInterfaces()
+        Dim Unchosen As MainForm = ShowForm(NewFolder())
+        Unchosen.StartButton.PerformClick()
+        Assert.True(WaitUntil(Function() Router(Unchosen).RouterControl.Message = "Error opening network interfaces, router cannot start", 3000))
+        Unchosen.Close()
         Dim Form As MainForm = StartedForm()
         Assert.True(Router(Form).RouterControl.RouterIsRunning)
         Assert.False(Form.StartButton.Enabled)
@@ -95,6 +101,18 @@ Public Class RouterTests
         Assert.NotNull(RelayedToIpTv(IgmpFrame(LanName & "peer", Client, Group, &H17, Group), "0x17", 3000))
         Assert.Null(r.RouterStatus.SubscribedMulticastGroups(Group))
         Assert.EndsWith("SelfRemoved", r.RouterStatus.ClientSubscriptionsTime(Group & "->" & Client))
+        ' A client whose address begins another client's address is a client of its own, and its
+        ' Leave, even sent twice, removes only itself.
+        Using Lan As New Peer(LanName & "peer", "igmp")
+            Lan.Send(IgmpFrame(LanName & "peer", Client & "0", Group, &H16, Group))
+            Assert.True(WaitUntil(Function() r.RouterStatus.SubscribedMulticastGroups(Group) IsNot Nothing, 3000))
+            Lan.Send(Report(Group))
+            Assert.True(WaitUntil(Function() r.RouterStatus.SubscribedMulticastGroups(Group) = "002 " & Client & "0 " & Client, 3000))
+            Lan.Send(IgmpFrame(LanName & "peer", Client, Group, &H17, Group))
+            Lan.Send(IgmpFrame(LanName & "peer", Client, Group, &H17, Group))
+            Assert.True(WaitUntil(Function() r.RouterStatus.PacketLeaveRequest = 3UL, 3000))
+        End Using
+        Assert.Equal("001 " & Client & "0", r.RouterStatus.SubscribedMulticastGroups(Group))
         StopForm(Form)
     End Sub
 
@@ -148,9 +166,11 @@ Public Class RouterTests
         Dim Form As MainForm = StartedForm()
         Dim r As APIgmpProuterProcess = Router(Form)
         r.RouterStatus.MembershipTimeout = 2
+        ' The second client's address begins with the first one's.
         Using Lan As New Peer(LanName & "peer", "igmp")
             Lan.Send(Report(Group))
-            Assert.True(WaitUntil(Function() r.RouterStatus.ClientLostRequest = 1UL, 6000))
+            Lan.Send(IgmpFrame(LanName & "peer", Client & "0", Group, &H16, Group))
+            Assert.True(WaitUntil(Function() r.RouterStatus.ClientLostRequest = 2UL, 6000))
         End Using
         Assert.EndsWith("Expired", r.RouterStatus.ClientSubscriptionsTime(Group & "->" & Client))
         Assert.Null(r.RouterStatus.SubscribedMulticastGroups(Group))

@@ -96,13 +96,14 @@ int GetPrivateProfileStringA(const char *section, const char *key, const char *d
     return length;
 }
 
+/* As Windows documents it: a value with no leading number, or below zero, reads as 0. */
 int GetPrivateProfileIntA(const char *section, const char *key, int def, const char *file)
 {
     char copy[LINE_SIZE], *end;
     const char *value = find_value(section, key, file, copy);
     if (!value) return def;
     long number = strtol(value, &end, 10);
-    return end == value ? 0 : (int)number;
+    return end == value || number < 0 ? 0 : (int)number;
 }
 
 /* Sets key=value in section, creating the file, section and key as needed; a null value removes
