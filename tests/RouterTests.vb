@@ -98,7 +98,8 @@ Public Class RouterTests
         Assert.Equal("001 " & Client, r.RouterStatus.SubscribedMulticastGroups(Group))
         Assert.Contains(Group, r.RouterStatus.InterfaceIpTvFilterRequested)
         WaitForIpTvFilter(r)
-        Assert.NotNull(RelayedToIpTv(IgmpFrame(LanName & "peer", Client, Group, &H17, Group), "0x17", 3000))
+        Dim Leave As EthernetPacket = IgmpFrame(LanName & "peer", Client, Group, &H17, Group)
+        Assert.NotNull(RelayedToIpTv(Leave, "0x17", 3000))
         Assert.Null(r.RouterStatus.SubscribedMulticastGroups(Group))
         Assert.EndsWith("SelfRemoved", r.RouterStatus.ClientSubscriptionsTime(Group & "->" & Client))
         ' A client whose address begins another client's address is a client of its own, and its
@@ -108,8 +109,8 @@ Public Class RouterTests
             Assert.True(WaitUntil(Function() r.RouterStatus.SubscribedMulticastGroups(Group) IsNot Nothing, 3000))
             Lan.Send(Report(Group))
             Assert.True(WaitUntil(Function() r.RouterStatus.SubscribedMulticastGroups(Group) = "002 " & Client & "0 " & Client, 3000))
-            Lan.Send(IgmpFrame(LanName & "peer", Client, Group, &H17, Group))
-            Lan.Send(IgmpFrame(LanName & "peer", Client, Group, &H17, Group))
+            Lan.Send(Leave)
+            Lan.Send(Leave)
             Assert.True(WaitUntil(Function() r.RouterStatus.PacketLeaveRequest = 3UL, 3000))
         End Using
         Assert.Equal("001 " & Client & "0", r.RouterStatus.SubscribedMulticastGroups(Group))
