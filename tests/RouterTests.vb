@@ -145,7 +145,7 @@ Public Class RouterTests
         Assert.True(r.RouterControl.RouterIsRunning)
         Assert.NotNull(RelayedToIpTv(Report(Group), "0x16", 3000))
         r.MyLogFlush()
-        Assert.Contains("Ignored: WRONG IGMP version (is it 3 ?) on Lan0 interface from " & Client, IO.File.ReadAllText(LogFile))
+        Assert.Contains("Ignored: WRONG IGMP version (is it 3 ?) on Lan0 interface from " & Client, ReadLog(LogFile))
         StopForm(Form)
     End Sub
 
@@ -186,10 +186,10 @@ Public Class RouterTests
         r.RouterStatus.RouterRestartTimeout = 2
         Assert.True(WaitUntil(Function()
                                   r.MyLogFlush()
-                                  Return IO.File.Exists(LogFile) AndAlso IO.File.ReadAllText(LogFile).Contains("Info : Router Restart Complete.")
+                                  Return IO.File.Exists(LogFile) AndAlso ReadLog(LogFile).Contains("Info : Router Restart Complete.")
                               End Function, 8000))
         r.RouterStatus.RouterRestartTimeout = 1800
-        Assert.Contains("Error: Restarting Router ...", IO.File.ReadAllText(LogFile))
+        Assert.Contains("Error: Restarting Router ...", ReadLog(LogFile))
         Assert.NotNull(RelayedToIpTv(Report(Group), "0x16", 3000))
         StopForm(Form)
     End Sub

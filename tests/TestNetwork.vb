@@ -151,6 +151,15 @@ Module TestNetwork
     End Function
 
     ''' <summary>
+    ''' The log file's text, read while the running router may hold it open for writing.
+    ''' </summary>
+    Public Function ReadLog(ByVal LogFile As String) As String
+        Using Reader As New IO.StreamReader(New IO.FileStream(LogFile, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite))
+            Return Reader.ReadToEnd()
+        End Using
+    End Function
+
+    ''' <summary>
     ''' A main window shown as the program shows it, with the config folder given in the registry.
     ''' </summary>
     Public Function ShowForm(ByVal ConfigFolder As String) As MainForm
