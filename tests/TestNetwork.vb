@@ -21,18 +21,18 @@ Module TestNetwork
     Public Sub MakeInterfaces()
         If Made Then Return
         ' Test interfaces are made only inside a network namespace made for the run.
-        If RunIp("netns identify " & Process.GetCurrentProcess.Id).Trim = "" Then Throw New InvalidOperationException("Run the tests with ip netns exec in a namespace made for the run")
+        If Run("ip", "netns identify " & Process.GetCurrentProcess.Id).Trim = "" Then Throw New InvalidOperationException("Run the tests with ip netns exec in a namespace made for the run")
         For Each Pair As String() In {New String() {IpTvName, IpTvIp}, New String() {LanName, LanIp}}
-            RunIp("link add " & Pair(0) & " type veth peer name " & Pair(0) & "peer")
-            RunIp("addr add " & Pair(1) & "/24 dev " & Pair(0))
-            RunIp("link set " & Pair(0) & " up")
-            RunIp("link set " & Pair(0) & "peer up")
+            Run("ip", "link add " & Pair(0) & " type veth peer name " & Pair(0) & "peer")
+            Run("ip", "addr add " & Pair(1) & "/24 dev " & Pair(0))
+            Run("ip", "link set " & Pair(0) & " up")
+            Run("ip", "link set " & Pair(0) & "peer up")
         Next
         Made = True
     End Sub
 
-    Private Function RunIp(ByVal Arguments As String) As String
-        Dim Info As New ProcessStartInfo("ip", Arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+    Private Function Run(ByVal Program As String, ByVal Arguments As String) As String
+        Dim Info As New ProcessStartInfo(Program, Arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True}
         Using p As Process = Process.Start(Info)
             Dim Output As String = p.StandardOutput.ReadToEnd()
             p.WaitForExit()
@@ -151,12 +151,11 @@ Module TestNetwork
     End Function
 
     ''' <summary>
-    ''' The log file's text, read while the running router may hold it open for writing.
+    ''' The log file's text, read by cat: under Mono, a handle of the test's own on the file would
+    ''' make the running router's open for writing fail, or fail itself.
     ''' </summary>
     Public Function ReadLog(ByVal LogFile As String) As String
-        Using Reader As New IO.StreamReader(New IO.FileStream(LogFile, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite))
-            Return Reader.ReadToEnd()
-        End Using
+        Return Run("cat", LogFile)
     End Function
 
     ''' <summary>
