@@ -90,12 +90,12 @@ Public Class DORLAFENIniFile
     ''' <param name="Filename">The path and name of the Init file</param>
     ''' <param name="Section">The section of the init file to look in</param>
     ''' <param name="Key">The key or ident to look in the section</param>
-    ''' <param name="DevaultValue">A default value in case the key is not found</param>
+    ''' <param name="DefaultValue">A default value in case the key is not found</param>
     ''' <returns>The value from the init file or the default value</returns>
     Public Function GetInteger(ByVal Filename As String, _
                ByVal Section As String, _
                ByVal Key As String, _
-               ByVal DevaultValue As Integer) As Integer
+               ByVal DefaultValue As Integer) As Integer
 
         ' Verify if Section has [ or  ]
         ' APIs completes will those characters -
@@ -103,7 +103,7 @@ Public Class DORLAFENIniFile
         Section = Section.Replace("]", "-")
 
         GetInteger = GetPrivateProfileInt(Section, Key, _
-          DevaultValue, Filename)
+          DefaultValue, Filename)
 
     End Function
 
@@ -113,12 +113,12 @@ Public Class DORLAFENIniFile
     ''' <param name="Filename">The path and name of the Init file</param>
     ''' <param name="Section">The section of the init file to look in</param>
     ''' <param name="Key">The key or ident to look in the section</param>
-    ''' <param name="DevaultValue">A default value in case the key is not found</param>
+    ''' <param name="DefaultValue">A default value in case the key is not found</param>
     ''' <returns>The value from the init file or the default value</returns>
     Public Function GetBoolean(ByVal Filename As String, _
                ByVal Section As String, _
                ByVal Key As String, _
-               ByVal DevaultValue As Boolean) As Boolean
+               ByVal DefaultValue As Boolean) As Boolean
 
         ' Verify if Section has [ or  ]
         ' APIs completes will those characters -
@@ -128,7 +128,7 @@ Public Class DORLAFENIniFile
         ' Any nonzero value reads as True. CInt(True) is -1, so a default of True is passed as
         ' -1 and still reads back as True.
         GetBoolean = CBool(GetPrivateProfileInt(Section, Key, _
-                     CInt(DevaultValue), Filename))
+                     CInt(DefaultValue), Filename))
 
     End Function
 
