@@ -75,8 +75,7 @@ Friend Class DORLAFENLogFile
                 End If
             End Try
         End If
-        Dim FileOpenByteBuffer(A.Length) As Byte
-        FileOpenByteBuffer = System.Text.Encoding.Default.GetBytes(A)
+        Dim FileOpenByteBuffer As Byte() = System.Text.Encoding.Default.GetBytes(A)
         Try
             ' If the open above failed, MyStream is still Nothing and the resulting exception
             ' is handled by this Catch.
@@ -106,7 +105,7 @@ Friend Class DORLAFENLogFile
     ''' <param name="A"></param>
     ''' <remarks></remarks>
     Public Sub LogStringLN(ByRef A As String)
-        LogString(A + Chr(13) & Chr(10))
+        LogString(A & vbCrLf)
     End Sub
 
     ''' <summary>
@@ -115,7 +114,7 @@ Friend Class DORLAFENLogFile
     ''' <param name="A"></param>
     ''' <remarks></remarks>
     Public Sub LogStringLNFlush(ByRef A As String)
-        LogString(A + Chr(13) & Chr(10))
+        LogString(A & vbCrLf)
         LogClose()
     End Sub
 
