@@ -412,7 +412,7 @@ Public Class APIgmpProuterProcess
         If EthPacket.Type = EthernetType.IPv4 Then
 
             ' Retrieve the Ethernet encapsulated IP Packet and relative information
-            IPv4 = CType(ReceivedPacket.Extract(Of IpPacket)(), IPv4Packet)
+            IPv4 = ReceivedPacket.Extract(Of IPv4Packet)()
 
             If IPv4.Protocol = ProtocolType.Igmp Then
 
@@ -441,7 +441,7 @@ Public Class APIgmpProuterProcess
                         PacketIdentification = PacketIdentification + 1
                         ' The Id runs 1..65534 and wraps back to 1. The reset also keeps the increment
                         ' from exceeding the UInt16 range.
-                        If PacketIdentification = 65535 Then PacketIdentification = 1
+                        If PacketIdentification = UInt16.MaxValue Then PacketIdentification = 1
                         ' Source address and Id both lie in the IP header, which is covered by the
                         ' checksum recomputed next. The IGMP checksum covers only the IGMP message, so
                         ' it stays valid.
@@ -504,7 +504,7 @@ Public Class APIgmpProuterProcess
                     ' we have to update identification number to make the checksum work
                     SyncLock IdentificationLock
                         PacketIdentification = PacketIdentification + 1
-                        If PacketIdentification = 65535 Then PacketIdentification = 1
+                        If PacketIdentification = UInt16.MaxValue Then PacketIdentification = 1
                         ' The UDP checksum covers the addresses, protocol and length but not the Id,
                         ' so changing the Id leaves it valid.
                         IPv4.Id = PacketIdentification
@@ -559,7 +559,7 @@ Public Class APIgmpProuterProcess
         If EthPacket.Type = EthernetType.IPv4 Then
 
             ' Retrieve the Ethernet encapsulated IP Packet and relative information
-            IPv4 = CType(ReceivedPacket.Extract(Of IpPacket)(), IPv4Packet)
+            IPv4 = ReceivedPacket.Extract(Of IPv4Packet)()
 
             If IPv4.Protocol = ProtocolType.Igmp Then
 
@@ -612,7 +612,7 @@ Public Class APIgmpProuterProcess
                         ' we have to update identification number to make the checksum work
                         SyncLock IdentificationLock
                             PacketIdentification = PacketIdentification + 1
-                            If PacketIdentification = 65535 Then PacketIdentification = 1
+                            If PacketIdentification = UInt16.MaxValue Then PacketIdentification = 1
                             IPv4.Id = PacketIdentification
                         End SyncLock
 
@@ -682,7 +682,7 @@ Public Class APIgmpProuterProcess
                         ' we have to update identification number to make the checksum work
                         SyncLock IdentificationLock
                             PacketIdentification = PacketIdentification + 1
-                            If PacketIdentification = 65535 Then PacketIdentification = 1
+                            If PacketIdentification = UInt16.MaxValue Then PacketIdentification = 1
                             IPv4.Id = PacketIdentification
                         End SyncLock
 
@@ -746,10 +746,10 @@ Public Class APIgmpProuterProcess
     ''' GroupAddressMaskRoutedIP must be set before capturing starts. GroupAddressMask must be in
     ''' the byte order of IPAddress.Address for the comparison to hold.
     ''' </summary>
-    Private Function IsAddressWithinRoutedMulticastRange(ByVal ThisAdsress As IPAddress) As Boolean
+    Private Function IsAddressWithinRoutedMulticastRange(ByVal ThisAddress As IPAddress) As Boolean
         ' we are checking whether an IP is within the [MulticastAddress/MulticastMask] range 
         ' if IpAddress (expressed as 32bit long) AND (NOT MulticastMask) = MulticastAddress then the address belongs to the given range
-        If (ThisAdsress.Address And (Not RouterStatus.GroupAddressMaskRoutedIP.Address)) = RouterStatus.GroupAddressMask Then
+        If (ThisAddress.Address And (Not RouterStatus.GroupAddressMaskRoutedIP.Address)) = RouterStatus.GroupAddressMask Then
             Return True
         Else
             Return False
@@ -823,12 +823,12 @@ Public Class APIgmpProuterProcess
                         If RouterStatus.ClientSubscriptionsTime(RouterStatus.SubscribedMulticastGroups.Keys(index) & "->" & SingleClientList(counter)).Contains(" ") Then Continue For
 
                         ' first get the time of the last subscription or renewal
-                        Dim LastRequestTime As DateTime = New DateTime(CType(ULong.Parse(RouterStatus.ClientSubscriptionsTime(RouterStatus.SubscribedMulticastGroups.Keys(index) & "->" & SingleClientList(counter))), Long))
+                        Dim LastRequestTime As DateTime = New DateTime(Long.Parse(RouterStatus.ClientSubscriptionsTime(RouterStatus.SubscribedMulticastGroups.Keys(index) & "->" & SingleClientList(counter))))
                         ' A tick is 100 ns, so 10,000,000 ticks make a second. For 60 s the limit is
                         ' 600,000,000 ticks. Every listed client has a stamp, written under the same
-                        ' lock when it was added. Unflagged stamps hold only digits, so ULong.Parse
+                        ' lock when it was added. Unflagged stamps hold only digits, so Long.Parse
                         ' succeeds.
-                        If Now.Subtract(LastRequestTime).Ticks > (CType(RouterStatus.MembershipTimeout, Long) * 10000000) Then
+                        If Now.Subtract(LastRequestTime).Ticks > RouterStatus.MembershipTimeout * TimeSpan.TicksPerSecond Then
 
                             ' If so, we have to invalidate the entry x
                             RouterStatus.ClientSubscriptionsTime(RouterStatus.SubscribedMulticastGroups.Keys(index) & "->" & SingleClientList(counter)) = RouterStatus.ClientSubscriptionsTime(RouterStatus.SubscribedMulticastGroups.Keys(index) & "->" & SingleClientList(counter)) & " Expired"

@@ -33,9 +33,8 @@ Module APIgmpProxyLib
 
             ' If a device has several addresses of one family, the last one read wins.
             For i As Integer = 0 To wdevice.Addresses.Count - 1
-                wdevice = CType(dev, WinPcap.WinPcapDevice)
                 'Returns IP Address
-                If wdevice.Addresses(i).Addr.sa_family = 2 Then
+                If wdevice.Addresses(i).Addr.sa_family = System.Net.Sockets.AddressFamily.InterNetwork Then
                     IpAddress = wdevice.Addresses(i).Addr.ipAddress.ToString
                 End If
 

@@ -349,7 +349,6 @@ Public Class MainForm
         Dim ExpirationDate() As String
         Dim Subscriptions As String
         Dim Expirations As String
-        Dim StrTmp As String
         Dim TimeInterval As Integer
 
         LabelRouterStatus.Text = MyIgmpRouterProcess.RouterControl.Message
@@ -391,8 +390,7 @@ Public Class MainForm
             If MyIgmpRouterProcess.RouterStatus.SubscribedMulticastGroups.Count > 0 Then Subscriptions = Subscriptions & "Subscription Expirations:" & vbCrLf
 
             For Each key As String In MyIgmpRouterProcess.RouterStatus.ClientSubscriptionsTime.Keys
-                StrTmp = MyIgmpRouterProcess.RouterStatus.ClientSubscriptionsTime(key)
-                ExpirationDate = StrTmp.Split(" "c)
+                ExpirationDate = MyIgmpRouterProcess.RouterStatus.ClientSubscriptionsTime(key).Split(" "c)
                 ' The value holds the time in ticks. A single token means the subscription is
                 ' active. A second token means it has expired, and that token is shown in
                 ' parentheses.
