@@ -50,14 +50,14 @@ Public Class APIgmpProuterProcess
         Public InterfaceIpTv As ICaptureDevice                                 ' Objet containing the data and the method to handle the IpTv device
         Public InterfaceLan0 As ICaptureDevice                                 ' Objet containing the data and the method to handle the Lan0 device
         Public InterfaceIpTvFilterRequested As String                          ' Keeps track of current requested IpTv interface capture mode (which BPF filter should be enabled)
-        Public IPAddresIpTv As IPAddress                                       ' IpTv IP address
-        Public IPAddresStringIpTv As String                                    ' IpTv IP address (string)
-        Public HWAddresIpTv As PhysicalAddress                                 ' IpTv Hardware address
-        Public HWAddresStringIpTv As String                                    ' IpTv Hardware address (string
-        Public IPAddresLan0 As IPAddress                                       ' Lan0 IP address
-        Public IPAddresStringLan0 As String                                    ' Lan0 IP address (string)
-        Public HWAddresLan0 As PhysicalAddress                                 ' Lan0 Hardware address
-        Public HWAddresStringLan0 As String                                    ' Lan0 Hardware address (string
+        Public IPAddressIpTv As IPAddress                                      ' IpTv IP address
+        Public IPAddressStringIpTv As String                                   ' IpTv IP address (string)
+        Public HWAddressIpTv As PhysicalAddress                                ' IpTv Hardware address
+        Public HWAddressStringIpTv As String                                   ' IpTv Hardware address (string
+        Public IPAddressLan0 As IPAddress                                      ' Lan0 IP address
+        Public IPAddressStringLan0 As String                                   ' Lan0 IP address (string)
+        Public HWAddressLan0 As PhysicalAddress                                ' Lan0 Hardware address
+        Public HWAddressStringLan0 As String                                   ' Lan0 Hardware address (string
         Public SubscribedMulticastGroups As Collections.Specialized.NameValueCollection      ' contains a list of Groups (and Client) subscribed on LAN0 (both IP addresses)
         ''' <summary>
         ''' The value is the tick count, optionally followed by " SelfRemoved" or " Expired". A new
@@ -280,14 +280,14 @@ Public Class APIgmpProuterProcess
             Dim temp As String() = CurrentDescription.Split(New [Char]() {" "c})
 
             ' and convert it to IpAddress and PhysicalAddress format in order to use both
-            RouterStatus.IPAddresStringIpTv = temp(0)
+            RouterStatus.IPAddressStringIpTv = temp(0)
             ' The description must start with an IPv4 address and a hardware address. Parse throws on
             ' a malformed address, and with a single token temp(1) fails; the Catch below returns 0.
-            RouterStatus.IPAddresIpTv = IPAddress.Parse(RouterStatus.IPAddresStringIpTv)
-            RouterStatus.HWAddresStringIpTv = temp(1).ToUpper
+            RouterStatus.IPAddressIpTv = IPAddress.Parse(RouterStatus.IPAddressStringIpTv)
+            RouterStatus.HWAddressStringIpTv = temp(1).ToUpper
             ' PhysicalAddress.Parse accepts dash separated or plain hex digits, hence colons are
             ' turned into dashes.
-            RouterStatus.HWAddresIpTv = PhysicalAddress.Parse(RouterStatus.HWAddresStringIpTv.Replace(":", "-"))
+            RouterStatus.HWAddressIpTv = PhysicalAddress.Parse(RouterStatus.HWAddressStringIpTv.Replace(":", "-"))
 
 
             ' Read the input from the config file for Lan0 interface (which is a string of numbers and names separated by 'blank' chars); and retrieve the two addresses strings
@@ -298,10 +298,10 @@ Public Class APIgmpProuterProcess
             temp = CurrentDescription.Split(New [Char]() {" "c})
 
             ' and convert it to IpAddress and PhysicalAddress format in order to use both
-            RouterStatus.IPAddresStringLan0 = temp(0)
-            RouterStatus.IPAddresLan0 = IPAddress.Parse(RouterStatus.IPAddresStringLan0)
-            RouterStatus.HWAddresStringLan0 = temp(1).ToUpper
-            RouterStatus.HWAddresLan0 = PhysicalAddress.Parse(RouterStatus.HWAddresStringLan0.Replace(":", "-"))
+            RouterStatus.IPAddressStringLan0 = temp(0)
+            RouterStatus.IPAddressLan0 = IPAddress.Parse(RouterStatus.IPAddressStringLan0)
+            RouterStatus.HWAddressStringLan0 = temp(1).ToUpper
+            RouterStatus.HWAddressLan0 = PhysicalAddress.Parse(RouterStatus.HWAddressStringLan0.Replace(":", "-"))
         Catch ex As Exception
             ' A description that is not an IP and a hardware address, such as the combo's prompt,
             ' finds no interface.
@@ -316,8 +316,8 @@ Public Class APIgmpProuterProcess
             CurrentDescription = dev.ToString().ToUpper
             ' The upper-cased device text must contain the IP address and the hardware address as
             ' plain hex digits. If several devices match, the last one wins.
-            If CurrentDescription.Contains(RouterStatus.IPAddresStringIpTv) And CurrentDescription.Contains(RouterStatus.HWAddresStringIpTv.Replace(":", "")) Then RouterStatus.InterfaceIpTv = dev
-            If CurrentDescription.Contains(RouterStatus.IPAddresStringLan0) And CurrentDescription.Contains(RouterStatus.HWAddresStringLan0.Replace(":", "")) Then RouterStatus.InterfaceLan0 = dev
+            If CurrentDescription.Contains(RouterStatus.IPAddressStringIpTv) And CurrentDescription.Contains(RouterStatus.HWAddressStringIpTv.Replace(":", "")) Then RouterStatus.InterfaceIpTv = dev
+            If CurrentDescription.Contains(RouterStatus.IPAddressStringLan0) And CurrentDescription.Contains(RouterStatus.HWAddressStringLan0.Replace(":", "")) Then RouterStatus.InterfaceLan0 = dev
 
         Next
 
@@ -434,7 +434,7 @@ Public Class APIgmpProuterProcess
                     RouterStatus.LastIGMPQueryTime = Now
 
                     ' we need to change IP address FROM the Router address (the incoming packer src address might be from another client)
-                    IPv4.SourceAddress = RouterStatus.IPAddresLan0
+                    IPv4.SourceAddress = RouterStatus.IPAddressLan0
 
                     ' we have to update identification number to make the checksum work
                     SyncLock IdentificationLock
@@ -452,7 +452,7 @@ Public Class APIgmpProuterProcess
                     IPv4.UpdateIPChecksum()
 
                     ' we need to replace Mac addresses with Router addresses
-                    EthPacket.SourceHardwareAddress = RouterStatus.HWAddresLan0
+                    EthPacket.SourceHardwareAddress = RouterStatus.HWAddressLan0
                     ' destination address need to stay the same SorceHwAddress is now PUBLIC !!!!
 
                     ' ready to send
@@ -607,7 +607,7 @@ Public Class APIgmpProuterProcess
                         CriticalBlockExit()
 
                         ' we need to change IP address to the Router address IpTv (the incoming Multicast packer src address is from another multicast attacher on the Lan0 side)
-                        IPv4.SourceAddress = RouterStatus.IPAddresIpTv
+                        IPv4.SourceAddress = RouterStatus.IPAddressIpTv
 
                         ' we have to update identification number to make the checksum work
                         SyncLock IdentificationLock
@@ -620,7 +620,7 @@ Public Class APIgmpProuterProcess
                         IPv4.UpdateIPChecksum()
 
                         ' we need to replace Mac addresses with Router addresses
-                        EthPacket.SourceHardwareAddress = RouterStatus.HWAddresIpTv
+                        EthPacket.SourceHardwareAddress = RouterStatus.HWAddressIpTv
                         ' DestinationHwAddress should stay the same, SourceHwAddress is now PUBLIC !!!!
 
                         ' ready to send
@@ -677,7 +677,7 @@ Public Class APIgmpProuterProcess
                         CriticalBlockExit()
 
                         ' we need to change IP address to the Router address IpTv (the incoming Multicast packer src address is from another multicast attacher on the Lan0 side)
-                        IPv4.SourceAddress = RouterStatus.IPAddresIpTv
+                        IPv4.SourceAddress = RouterStatus.IPAddressIpTv
 
                         ' we have to update identification number to make the checksum work
                         SyncLock IdentificationLock
@@ -690,7 +690,7 @@ Public Class APIgmpProuterProcess
                         IPv4.UpdateIPChecksum()
 
                         ' we need to replace Mac addresses with Router addresses
-                        EthPacket.SourceHardwareAddress = RouterStatus.HWAddresIpTv
+                        EthPacket.SourceHardwareAddress = RouterStatus.HWAddressIpTv
 
                         ' ready to send
                         ' number of packets sent by the router to the IpTv interface
