@@ -437,16 +437,10 @@ Public Class APIgmpProuterProcess
                     IPv4.SourceAddress = RouterStatus.IPAddressLan0
 
                     ' we have to update identification number to make the checksum work
-                    SyncLock IdentificationLock
-                        PacketIdentification = PacketIdentification + 1
-                        ' The Id runs 1..65534 and wraps back to 1. The reset also keeps the increment
-                        ' from exceeding the UInt16 range.
-                        If PacketIdentification = UInt16.MaxValue Then PacketIdentification = 1
-                        ' Source address and Id both lie in the IP header, which is covered by the
-                        ' checksum recomputed next. The IGMP checksum covers only the IGMP message, so
-                        ' it stays valid.
-                        IPv4.Id = PacketIdentification
-                    End SyncLock
+                    ' Source address and Id both lie in the IP header, which is covered by the
+                    ' checksum recomputed next. The IGMP checksum covers only the IGMP message, so
+                    ' it stays valid.
+                    IPv4.Id = NextPacketIdentification()
 
                     ' Recalculate checksums
                     IPv4.UpdateIPChecksum()
@@ -502,13 +496,9 @@ Public Class APIgmpProuterProcess
 
                     ' we leave the source addresses untouched, we only update the identification and checksum
                     ' we have to update identification number to make the checksum work
-                    SyncLock IdentificationLock
-                        PacketIdentification = PacketIdentification + 1
-                        If PacketIdentification = UInt16.MaxValue Then PacketIdentification = 1
-                        ' The UDP checksum covers the addresses, protocol and length but not the Id,
-                        ' so changing the Id leaves it valid.
-                        IPv4.Id = PacketIdentification
-                    End SyncLock
+                    ' The UDP checksum covers the addresses, protocol and length but not the Id,
+                    ' so changing the Id leaves it valid.
+                    IPv4.Id = NextPacketIdentification()
 
                     ' Recalculate checksums
                     IPv4.UpdateIPChecksum()
@@ -610,11 +600,7 @@ Public Class APIgmpProuterProcess
                         IPv4.SourceAddress = RouterStatus.IPAddressIpTv
 
                         ' we have to update identification number to make the checksum work
-                        SyncLock IdentificationLock
-                            PacketIdentification = PacketIdentification + 1
-                            If PacketIdentification = UInt16.MaxValue Then PacketIdentification = 1
-                            IPv4.Id = PacketIdentification
-                        End SyncLock
+                        IPv4.Id = NextPacketIdentification()
 
                         ' Recalculate checksums
                         IPv4.UpdateIPChecksum()
@@ -680,11 +666,7 @@ Public Class APIgmpProuterProcess
                         IPv4.SourceAddress = RouterStatus.IPAddressIpTv
 
                         ' we have to update identification number to make the checksum work
-                        SyncLock IdentificationLock
-                            PacketIdentification = PacketIdentification + 1
-                            If PacketIdentification = UInt16.MaxValue Then PacketIdentification = 1
-                            IPv4.Id = PacketIdentification
-                        End SyncLock
+                        IPv4.Id = NextPacketIdentification()
 
                         ' Recalculate checksums
                         IPv4.UpdateIPChecksum()
@@ -756,6 +738,19 @@ Public Class APIgmpProuterProcess
         End If
     End Function
 
+
+    ''' <summary>
+    ''' Returns the next IP Id. The Id runs 1..65534 and wraps back to 1. Both capture threads call
+    ''' this, so the update runs under IdentificationLock.
+    ''' </summary>
+    Private Function NextPacketIdentification() As UInt16
+        SyncLock IdentificationLock
+            PacketIdentification = PacketIdentification + 1
+            ' The reset also keeps the increment from exceeding the UInt16 range.
+            If PacketIdentification = UInt16.MaxValue Then PacketIdentification = 1
+            Return PacketIdentification
+        End SyncLock
+    End Function
 
     Private Function CalculateIgmpCheckSum(ByVal SomeBytes() As Byte) As Int16
         ' the ones complement sum is calculated using the PacketDotNet library, then its two bytes are swapped
